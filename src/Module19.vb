@@ -1,0 +1,113 @@
+Module Module19
+
+    Private printingText As String
+    Private printingPosition As Integer
+    Private printFont As Font
+
+    Public Sub printGraph()
+
+        ' An empty Picture1 is taken to mean no race is loaded.
+        If frm00Main.Picture1.Image Is Nothing Then
+            MessageBox.Show("レースが読込まれていません。", "エラー", _
+            MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Exit Sub
+        End If
+
+        Dim ps As Drawing.Printing.PaperSize
+
+        Dim pd As New Drawing.Printing.PrintDocument
+
+        Dim indexA4 As Drawing.Printing.PaperKind = Drawing.Printing.PaperKind.A4
+
+        Dim flag As Boolean = False
+
+        ' If several A4 entries exist the last one wins. With none, the printer's default size
+        ' stays.
+        For Each ps In pd.PrinterSettings.PaperSizes
+            If ps.Kind = indexA4 Then
+                pd.DefaultPageSettings.PaperSize = ps
+                flag = True
+            End If
+        Next
+
+        ' This is set before the dialog so landscape A4 is its starting choice, though the user
+        ' may still change it.
+        pd.DefaultPageSettings.Landscape = True
+
+        AddHandler pd.PrintPage, _
+        New Drawing.Printing.PrintPageEventHandler(AddressOf pd_PrintPage)
+
+        Dim realPage As New PageSetupDialog()
+        realPage.Document = pd
+        If realPage.ShowDialog() = DialogResult.OK Then
+            pd.Print()
+        End If
+
+    End Sub
+    Private Sub pd_PrintPage(ByVal sender As Object, ByVal e As Drawing.Printing.PrintPageEventArgs)
+
+        Dim xWidth As Integer = 10
+
+        Dim PrintFont1 As Font = New Font("MS UI Gothic", 6)
+
+        Dim writei As Integer
+
+        Dim objImage As Image
+
+        Dim targetImageX As Integer
+        Dim targetImageY As Integer
+
+        ' The charts form four columns by four rows, so a margin area 1000 wide gives cells 250
+        ' wide.
+        targetImageX = CInt(e.MarginBounds.Width / 4)
+        targetImageY = CInt(e.MarginBounds.Height / 4)
+
+
+        Dim writeText As String
+
+        Dim xwidth2 As Integer = e.MarginBounds.Left
+        Dim yheight2 As Integer = e.MarginBounds.Top
+
+
+        '最後の次の行を除去する
+        writeText = frm00Main.Label1.Text
+        ' Line breaks are removed so the label prints as one line above the charts.
+        writeText = writeText.Replace(vbCr, "").Replace(vbLf, "")
+
+        e.Graphics.DrawString(writeText, PrintFont1, Brushes.Black, e.MarginBounds.Left, e.MarginBounds.Top)
+
+        ' Each chart is drawn into Picture1 and copied to the page before the next runner replaces
+        ' it.
+        For j As Integer = 1 To R_tousuu
+
+            drawGraph(j)
+
+            ' xWidth is a drop of 10 hundredths of an inch below the header. Runner 6 lands in
+            ' column 2, row 2. Runners past 16 match no case and reuse the previous position.
+            Select Case j
+                Case 1, 2, 3, 4
+                    xwidth2 = e.MarginBounds.Left + targetImageX * (j - 1)
+                    yheight2 = e.MarginBounds.Top + xWidth
+                Case 5, 6, 7, 8
+                    xwidth2 = e.MarginBounds.Left + targetImageX * (j - 5)
+                    yheight2 = e.MarginBounds.Top + targetImageY * 1 + xWidth
+                Case 9, 10, 11, 12
+                    xwidth2 = e.MarginBounds.Left + targetImageX * (j - 9)
+                    yheight2 = e.MarginBounds.Top + targetImageY * 2 + xWidth
+                Case 13, 14, 15, 16
+                    xwidth2 = e.MarginBounds.Left + targetImageX * (j - 13)
+                    yheight2 = e.MarginBounds.Top + targetImageY * 3 + xWidth
+            End Select
+
+            objImage = frm00Main.Picture1.Image
+
+            e.Graphics.DrawImage(objImage, xwidth2, yheight2, targetImageX, targetImageY)
+
+        Next
+
+        ' Everything is printed on one page.
+        e.HasMorePages = False
+
+    End Sub
+
+End Module
