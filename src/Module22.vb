@@ -72,7 +72,7 @@ Module Module22
         tbl.DefaultVerticalAlignment = Element.ALIGN_MIDDLE
         tbl.Padding = 3
         tbl.Spacing = 0
-        tbl.BorderColor = New iTextSharp.text.Color(0, 0, 0)
+        tbl.BorderColor = New iTextSharp.text.BaseColor(0, 0, 0)
 
 
         Dim cell As Cell

@@ -63,7 +63,7 @@ Module Module24
         eTable.Padding = 3
         'セルの間の余白指定
         eTable.Spacing = 0
-        eTable.BorderColor = New Color(0, 0, 0)             '線の色
+        eTable.BorderColor = New BaseColor(0, 0, 0)             '線の色
 
         cell = New Cell(New Phrase("title", myFont))
         ' The label cell uses a lighter gray and the date cell a darker 0.6.

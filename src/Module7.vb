@@ -344,7 +344,7 @@ Module Module7
         For i = 1 To R_tousuu
             intT = InStr(intT, strHtml, "horseNum")
 
-            intT = InStr(intT + 8, strHtml, i)
+            intT = InStr(intT + 8, strHtml, i & "")
 
             ' A position of 100 or less is treated as not found, and that horse is skipped.
             If intT > 100 Then
@@ -430,7 +430,7 @@ Module Module7
         '枠番の取得
         For i = 1 To R_tousuu
             intT = InStr(intT, strHtml, "horseNum")
-            intT = InStr(intT + 8, strHtml, i)
+            intT = InStr(intT + 8, strHtml, i & "")
             intQ = intT
             If intT > 100 Then
                 ' The frame cell comes before the horse number, so the search starts 200

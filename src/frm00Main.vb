@@ -193,7 +193,7 @@ Public Class frm00Main
     Private Sub HScrollBar1_ValueChanged(sender As System.Object, e As System.EventArgs) Handles HScrollBar1.ValueChanged
 
 
-        If HScrollBar1.Value <= -9 Then
+        If HScrollBar1.Value <= -9 AndAlso Created Then
             ' Only scrollbar values of -9 or less move the graph. The shift is 30 per step from
             ' -9, so -9 gives 0, -20 gives -330 and -60 gives -1530. Values above -9 keep the last
             ' shift and do not redraw.
