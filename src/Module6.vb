@@ -196,6 +196,7 @@ Module Module6
                         F_appPath() & "\narbase.dat", _
                         Microsoft.VisualBasic.FileIO.UIOption.OnlyErrorDialogs, _
                         Microsoft.VisualBasic.FileIO.UICancelOption.DoNothing)
+                My.Computer.FileSystem.CopyFile(F_myPath() & "\CodeTable.csv", F_appPath() & "\CodeTable.csv", True)
                 System.Threading.Thread.Sleep(1000)
             Catch ex As System.Exception
                 MsgBox("ファイルコピーエラー")

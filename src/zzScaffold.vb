@@ -16,25 +16,6 @@ Public Class ZclsDBImport
 End Class
 '=== END ZclsDBImport ===
 
-'=== BLOCK cIni ZclsCodeConv (issue 4) ===
-Public Class cIni
-    Public Sub New(ByVal path As String)
-    End Sub
-    Public Function GetIniString(ByVal s As String, ByVal k As String, ByVal d As String) As String
-        Return d
-    End Function
-    Public Sub SetIniString(ByVal s As String, ByVal k As String, ByVal v As String)
-        Throw New NotImplementedException()
-    End Sub
-End Class
-Public Class ZclsCodeConv
-    Public FileName As String
-    Public Function GetCodeName(ByVal t As String, ByVal c As String, ByVal n As Object) As String
-        Throw New NotImplementedException()
-    End Function
-End Class
-'=== END cIni ZclsCodeConv ===
-
 '=== BLOCK subBabaFile (issue 9) ===
 Module zzScaffoldBaba
     Public Sub subBabaFile()
