@@ -320,8 +320,8 @@ Module Module18
     End Sub
     Private Sub db書込みOLD()
 
-        Dim cnn As New System.Data.OleDb.OleDbConnection
-        Dim cmd As New System.Data.OleDb.OleDbCommand
+        Dim cnn As New OleDb.OleDbConnection
+        Dim cmd As New OleDb.OleDbCommand
         Dim ix As Integer
         Dim strSQL, outYN As String
         Dim i02 As Integer

@@ -128,8 +128,8 @@ Module Module25
     '---------------------------------------------------------------------------
     Private Sub modWriteKaisai(ByVal RecordSpec As String, ByVal DataKubun As String, ByVal Year As String, _
                                 ByVal MonthDay As String, ByVal JyoCD As String, ByVal Kaiji As String, ByVal Nichiji As String)
-        Dim cn As New System.Data.OleDb.OleDbConnection
-        Dim cmd As New System.Data.OleDb.OleDbCommand
+        Dim cn As New OleDb.OleDbConnection
+        Dim cmd As New OleDb.OleDbCommand
         Dim CNT As Integer
         Dim strSQL As String
         cn.ConnectionString = _

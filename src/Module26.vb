@@ -569,9 +569,9 @@ Module Module26
         frm00Main.StatusLabel1.Text = "出走表読込中・・・"
         frm00Main.Refresh()
 
-        Dim oleCon As New System.Data.OleDb.OleDbConnection(strConnectString)
+        Dim oleCon As New OleDb.OleDbConnection(strConnectString)
         strAnswer = "SELECT * FROM RACE"
-        Dim oleAda As New System.Data.OleDb.OleDbDataAdapter(strAnswer, oleCon)
+        Dim oleAda As New OleDb.OleDbDataAdapter(strAnswer, oleCon)
         Dim oleDs As New DataSet("dsBaba")
         Dim oleDv As DataView
 
@@ -681,9 +681,9 @@ Module Module26
 
         oleCon.Close()
         '-----------------------Umaテーブル読込み-----------------------
-        oleCon = New System.Data.OleDb.OleDbConnection(strConnectString)
+        oleCon = New OleDb.OleDbConnection(strConnectString)
         strAnswer = "SELECT * FROM UMA_RACE"
-        oleAda = New System.Data.OleDb.OleDbDataAdapter(strAnswer, oleCon)
+        oleAda = New OleDb.OleDbDataAdapter(strAnswer, oleCon)
         oleDs = New DataSet("dsBaba")
         oleAda.Fill(oleDs, "dsBaba")
 
@@ -732,11 +732,11 @@ Module Module26
         frm00Main.Refresh()
 
         '-----------------------出走履歴読込み-----------------------
-        oleCon = New System.Data.OleDb.OleDbConnection(strConnectString)
+        oleCon = New OleDb.OleDbConnection(strConnectString)
         ' The whole UMA_RACE table is loaded once, then filtered per horse inside the loop.
         strAnswer = "SELECT * FROM UMA_RACE"
         strAnswer = strAnswer & " ORDER BY Year DESC,MonthDay DESC"
-        oleAda = New System.Data.OleDb.OleDbDataAdapter(strAnswer, oleCon)
+        oleAda = New OleDb.OleDbDataAdapter(strAnswer, oleCon)
         oleDs = New DataSet("dsUma")
         oleAda.Fill(oleDs, "dsUma")
 
@@ -825,9 +825,9 @@ Module Module26
 
         ' RACE is loaded again in full for the second pass, and each past run is matched by
         ' filter.
-        oleCon = New System.Data.OleDb.OleDbConnection(strConnectString)
+        oleCon = New OleDb.OleDbConnection(strConnectString)
         strAnswer = "SELECT * FROM RACE"
-        oleAda = New System.Data.OleDb.OleDbDataAdapter(strAnswer, oleCon)
+        oleAda = New OleDb.OleDbDataAdapter(strAnswer, oleCon)
         oleDs = New DataSet("dsUma")
         oleAda.Fill(oleDs, "dsUma")
 

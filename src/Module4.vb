@@ -1,6 +1,6 @@
 Option Strict Off
 Option Explicit On
-Imports System.Data.Oledb
+Imports OleDb
 Module Module4
     ''' <summary>
     ''' booJraVan picks the source; both paths read the same T_kaisai table of narbase.dat and fill

@@ -81,9 +81,9 @@ Module Module6
 
     'ver1.3.5追加
     Public Sub subSetKigen()
-        Dim objConnect As New System.Data.OleDb.OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0; Data Source=" & F_appPath() & "\narbase.dat;Persist Security Info=True;Jet OLEDB:Database Password=DB_PASSWORD_PLACEHOLDER")
+        Dim objConnect As New OleDb.OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0; Data Source=" & F_appPath() & "\narbase.dat;Persist Security Info=True;Jet OLEDB:Database Password=DB_PASSWORD_PLACEHOLDER")
         Dim strSQL As String = "SELECT * FROM version"
-        Dim adpAdapter As New System.Data.OleDb.OleDbDataAdapter(strSQL, objConnect)
+        Dim adpAdapter As New OleDb.OleDbDataAdapter(strSQL, objConnect)
         Dim dsVersion As New DataSet("dsVersion")
         adpAdapter.Fill(dsVersion, "dsVersion")
 
@@ -196,6 +196,8 @@ Module Module6
                         F_appPath() & "\narbase.dat", _
                         Microsoft.VisualBasic.FileIO.UIOption.OnlyErrorDialogs, _
                         Microsoft.VisualBasic.FileIO.UICancelOption.DoNothing)
+                My.Computer.FileSystem.CopyFile(F_myPath() & "\JraVanDB.mdb", F_appPath() & "\JraVanDB.mdb", Microsoft.VisualBasic.FileIO.UIOption.OnlyErrorDialogs, Microsoft.VisualBasic.FileIO.UICancelOption.DoNothing)
+                My.Computer.FileSystem.CopyFile(F_myPath() & "\kaisai.mdb", F_appPath() & "\kaisai.mdb", Microsoft.VisualBasic.FileIO.UIOption.OnlyErrorDialogs, Microsoft.VisualBasic.FileIO.UICancelOption.DoNothing)
                 System.Threading.Thread.Sleep(1000)
             Catch ex As System.Exception
                 MsgBox("ファイルコピーエラー")
