@@ -172,6 +172,38 @@ Module Module12
         On Error GoTo 0
     End Sub
 
+    ''' <summary>
+    ''' グラフ画面の馬一覧。0行目は見出し、k行目がk番の馬（行クリックで nowUno = 行番号、drawGraph が2,3列目を色付け）。
+    ''' </summary>
+    Public Sub writeGraphGrid()
+        Dim i As Integer
+
+        With frm00Main.DataGridView1
+            .AllowUserToAddRows = False
+            .ColumnCount = 4
+            .RowCount = R_tousuu + 1
+            .RowHeadersVisible = False
+            .ColumnHeadersVisible = False
+            .ReadOnly = True
+            .DefaultCellStyle.SelectionBackColor = Color.LightBlue
+            .DefaultCellStyle.SelectionForeColor = Color.Blue
+            .DefaultCellStyle.Font = New Font("MSゴシック", 9)
+
+            .Item(0, 0).Value = "枠"
+            .Item(1, 0).Value = "馬番"
+            .Item(2, 0).Value = "印"
+            .Item(3, 0).Value = "馬名"
+
+            For i = 1 To R_tousuu
+                .Item(0, i).Value = U_waku(i, 0)
+                .Item(1, i).Value = i
+                .Item(2, i).Value = sirusi(i)
+                .Item(3, i).Value = U_name(i)
+            Next
+        End With
+
+    End Sub
+
 
     Private Sub insta_label(ByVal ichi As Single)
         ' 指定した場所にタイトル作成
@@ -789,7 +821,7 @@ Err_btnSave_Click:
             X1 = Sx + (Gw / retu * gyo) - 10 - tmpVar2
             Y1 = Sy + Gh + 5
             ' Six 70-day steps span the 420-day window.
-            g.DrawString(Format(R_date.AddDays(-420 + (70 * gyo) - GraphShift), "M/d"), normalFont, Brushes.Black, X1, Y1) ' フォントオブジェクトを使用して文字描画
+            g.DrawString(Format(R_date.AddDays(-420 + (70 * gyo) + GraphShift), "M/d"), normalFont, Brushes.Black, X1, Y1) ' フォントオブジェクトを使用して文字描画
         Next
 
         ' 基準スピード指数線

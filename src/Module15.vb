@@ -19,6 +19,93 @@ Module Module15
     Dim RirekiNo As Long 'Loop Rireki No
     Dim tarPic As Windows.Forms.PictureBox
 
+    ''' <summary>
+    ''' 分析タブの初期設定（レース読込ごと）。gridBunseki / gridBunsekiT は i-1 行目が i 番の馬
+    ''' （1列目の馬番は Integer：WriteGridBunseki* がこれでソートを戻す）。絞込みコンボには sel* が
+    ''' 判定する表記を入れ、各先頭の条件で分析を表示する。
+    ''' </summary>
+    Sub iniBunseki()
+        Dim i As Integer
+        Dim grid As DataGridView
+        Dim header() As String = {"枠", "馬番", "印", "馬名", "性齢", "騎手", "斤量", "平均指数", "最高指数", "平均上り指数", "最高上り指数", "着度数", "勝率", "複勝率"}
+
+        With frm00Main.gridBunseki
+            .AllowUserToAddRows = False
+            .Rows.Clear()
+            .ColumnCount = 14
+            .RowCount = R_tousuu
+        End With
+        With frm00Main.gridBunsekiT
+            .AllowUserToAddRows = False
+            .Rows.Clear()
+            .ColumnCount = 13
+            .RowCount = R_tousuu
+        End With
+
+        For i = 0 To 13
+            frm00Main.gridBunseki.Columns(i).HeaderText = header(i)
+            If i < 4 Then frm00Main.gridBunsekiT.Columns(i).HeaderText = header(i)
+        Next
+
+        For i = 1 To R_tousuu
+            For Each grid In New DataGridView() {frm00Main.gridBunseki, frm00Main.gridBunsekiT}
+                grid.Item(0, i - 1).Value = U_waku(i, 0)
+                grid.Item(1, i - 1).Value = i
+                grid.Item(2, i - 1).Value = sirusi(i)
+                grid.Item(3, i - 1).Value = U_name(i)
+            Next
+            frm00Main.gridBunseki.Item(4, i - 1).Value = U_seirei(i)
+            frm00Main.gridBunseki.Item(5, i - 1).Value = U_kisyu(i, 0)
+            frm00Main.gridBunseki.Item(6, i - 1).Value = U_hutan(i, 0)
+        Next
+
+        '絞込み条件（sel* の判定する表記）
+        Dim kikan() As String = {"全期間", "3ヶ月以内", "6ヶ月以内", "1年以内", "1.5年以内", "2年以内"}
+        Dim zyo() As String = {"全場", R_zyo, "右回り", "左回り", "大回り", "小回り", "右大回り", "左大回り", "右小回り", "左小回り", "中央のみ"}
+        Dim siba() As String = {"芝+D", "芝", "D"}
+        Dim baba() As String = {"全馬場", "良", "稍重", "重", "不良", "良+稍重", "重+不良"}
+        Dim waku() As String = {"全枠", "内枠", "中枠", "外枠"}
+        Dim kyori As New List(Of String)
+        kyori.Add("全距離")
+        kyori.Add(Format(R_kyori, "#m"))
+        kyori.Add(Format(R_kyori - 100, "#m") & "～" & Format(R_kyori + 100, "#m"))
+        kyori.Add(Format(R_kyori - 200, "#m") & "～" & Format(R_kyori + 200, "#m"))
+        kyori.Add("～" & Format(R_kyori - 200, "#m"))
+        kyori.Add(Format(R_kyori + 200, "#m") & "～")
+        kyori.Add("～1100m")
+        For i = 1200 To 2900 Step 100
+            If i <> R_kyori Then kyori.Add(Format(i, "#m"))
+        Next
+        kyori.Add("3000m～")
+
+        setCmbBunseki(frm00Main.cmbKikan, kikan)
+        setCmbBunseki(frm00Main.cmbKikanT, kikan)
+        setCmbBunseki(frm00Main.cmbZyo, zyo)
+        setCmbBunseki(frm00Main.cmbZyoT, zyo)
+        setCmbBunseki(frm00Main.cmbSiba, siba)
+        setCmbBunseki(frm00Main.cmbSibaT, siba)
+        setCmbBunseki(frm00Main.cmbKyori, kyori.ToArray)
+        setCmbBunseki(frm00Main.cmbBaba, baba)
+        setCmbBunseki(frm00Main.cmbBabaT, baba)
+        setCmbBunseki(frm00Main.cmbWaku, waku)
+        setCmbBunseki(frm00Main.cmbWakuT, waku)
+
+        '既定の条件で分析
+        Call anaSisuuTekisei()
+        Call anaTimeTekisei()
+        For i = 1 To 9
+            frm00Main.gridBunsekiT.Columns(i + 3).HeaderText = Format(anaKyori(i), "#m")
+        Next
+
+    End Sub
+
+    Private Sub setCmbBunseki(ByVal cmb As ComboBox, ByVal labels() As String)
+        cmb.DropDownStyle = ComboBoxStyle.DropDownList
+        cmb.Items.Clear()
+        cmb.Items.AddRange(labels)
+        cmb.SelectedIndex = 0
+    End Sub
+
     Sub anaTimeTekisei()
 
         ' Sized once for all nine distances. Each runner's entry is reset to 1000 at the start of
@@ -59,7 +146,7 @@ Module Module15
             For RirekiNo = 1 To lngMaxRireki
 
                 'データがない場合はスキップ
-                If U_time(tarNo, RirekiNo) = 0 And U_date(tarNo, RirekiNo) >= R_date Then
+                If U_time(tarNo, RirekiNo) = 0 Or U_date(tarNo, RirekiNo) >= R_date Then
                     GoTo TimeNext
                 End If
 
@@ -167,7 +254,7 @@ journalError:
             For RirekiNo = 1 To lngMaxRireki
 
                 'データがない場合はスキップ
-                If U_sisuu(tarNo, RirekiNo) = 0 And U_date(tarNo, RirekiNo) >= R_date Then
+                If U_sisuu(tarNo, RirekiNo) = 0 Or U_date(tarNo, RirekiNo) >= R_date Then
                     GoTo SisuuNext
                 End If
 

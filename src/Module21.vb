@@ -140,6 +140,7 @@ errShori:
         Dim q1, q2 As Integer
         Dim vLoop As Integer
         With frm00Main.gridTaisen
+            .AllowUserToAddRows = False
             If taiCount > 0 Then
                 ' UBound equals the race count because slot 0 is unused: 3 races give 10 columns.
                 .ColumnCount = 7 + UBound(TaisenRaceZyun)

@@ -858,6 +858,7 @@ defErr:
         Dim j As Integer
 
         With frm00Main.gridKensyou
+            .AllowUserToAddRows = False
             .ColumnCount = 11
             .RowCount = R_tousuu + 1
 

@@ -229,6 +229,7 @@ Module Module9
 
         'マス目設定
         With frm00Main.gridPrintBacyu
+            .AllowUserToAddRows = False
             ' There are 6 fixed columns (gate, number, mark, name, figures, jockey) and 10 pairs
             ' of figure and history columns, 6 + 20 = 26.
             .ColumnCount = 26

@@ -43,14 +43,6 @@ Module zzScaffoldBaba
 End Module
 '=== END subBabaFile ===
 
-'=== BLOCK grids (issue 5) ===
-Module zzScaffoldGrids
-    Public Sub writeGraphGrid()
-    End Sub
-    Public Sub iniBunseki()
-    End Sub
-End Module
-'=== END grids ===
 
 '=== BLOCK frm02Kanri (issue 10) ===
 Public Class frm02Kanri
