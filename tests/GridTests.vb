@@ -1,0 +1,103 @@
+Imports System.Drawing
+
+''' <summary>
+''' The race display after a read: the program's own post-read routines (drawPrintBacyu, writeGraphGrid,
+''' drawGraph, iniBunseki, drawTaisen, in funRaceRead's order) on a small race put into the globals the
+''' way the readers fill them, and the main form's handlers on the grids.
+''' </summary>
+Public Class GridTests
+    Implements IDisposable
+
+    ' 3 runners, 東京 芝1600 on 2024/05/26. Runners 1 and 2 met in 東京11R of 2024/04/28; runner 2 did
+    ' not finish (time 0, index 0) a 芝1600 at 中山; runner 3 ran once, on dirt, 98 days before.
+    Private Shared Function ShowRace() As frm00Main
+        setRedim(18, lngMaxRireki)
+        R_tousuu = 3
+        R_date = #5/26/2024#
+        R_zyo = "Ｊ東京"
+        R_kyori = 1600
+        R_siba = 1
+        Dim names() As String = {"", "アルファ", "ベータ", "ガンマ"}
+        Dim marks() As String = {"", "◎", "○", "▲"}
+        For i As Integer = 1 To 3
+            U_waku(i, 0) = i
+            U_name(i) = names(i)
+            sirusi(i) = marks(i)
+        Next
+        Run(1, 1, #4/28/2024#, "Ｊ東京", 0, 1, 94.0F, 80)
+        Run(1, 2, #10/1/2023#, "Ｊ中山", 0, 3, 121.0F, 70)
+        U_kyori(1, 2) = 2000
+        Run(2, 1, #4/28/2024#, "Ｊ東京", 0, 2, 94.2F, 78)
+        Run(2, 2, #3/10/2024#, "Ｊ中山", 0, 0, 0, 0)
+        Run(3, 1, #2/18/2024#, "Ｊ東京", 1, 5, 96.5F, 60)
+
+        ' Errors raise instead of showing a message box.
+        booKanri = True
+        Dim f As frm00Main = WindowsApplication1.My.MyProject.Forms.frm00Main
+        drawPrintBacyu()
+        writeGraphGrid()
+        GraphShift = 0
+        drawGraph(1)
+        iniBunseki()
+        drawTaisen()
+        Return f
+    End Function
+
+    ' One past run: 11R, 芝1600 unless dirt, good going, 16 runners.
+    Private Shared Sub Run(u As Integer, k As Integer, d As Date, zyo As String, dirt As Integer, cyaku As Integer,
+                           time As Single, sisuu As Single)
+        U_date(u, k) = d : U_zyo(u, k) = zyo : U_rno(u, k) = 11 : U_siba(u, k) = 1 - dirt : U_kyori(u, k) = 1600
+        U_baba(u, k) = 1 : U_cyaku(u, k) = cyaku : U_tousuu(u, k) = 16 : U_time(u, k) = time
+        U_sisuu(u, k) = sisuu : U_sisuu3f(u, k) = sisuu / 2 : U_waku(u, k) = u
+    End Sub
+
+    ' The form's own event handler, as a click on the (hidden) form would call it.
+    Private Shared Sub Handler(f As frm00Main, name As String, e As EventArgs)
+        GetType(frm00Main).GetMethod(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, {f, e})
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        booKanri = False
+    End Sub
+
+    <Fact>
+    Public Sub EveryRunnerIsListed()
+        Dim f As frm00Main = ShowRace()
+        ' 馬柱: row k-1; graph list: row k; 対戦表: row k-1 and a column for the race runners 1 and 2 ran.
+        Assert.Equal("ガンマ" & vbCrLf, f.gridPrintBacyu(3, 2).Value)
+        Assert.Equal("ガンマ", f.DataGridView1(3, 3).Value)
+        Assert.Equal("ガンマ", f.gridTaisen(3, 2).Value)
+        Assert.Equal("1着 80", f.gridTaisen(7, 0).Value)
+        Assert.Equal("2着 78", f.gridTaisen(7, 1).Value)
+    End Sub
+
+    <Fact>
+    Public Sub RowClickDrawsThatRunner()
+        Dim f As frm00Main = ShowRace()
+        f.DataGridView1.CurrentCell = f.DataGridView1(3, 3)
+        Handler(f, "DataGridView1_CellClick", New DataGridViewCellEventArgs(3, 3))
+        Assert.Equal(3, nowUno)
+        Assert.Equal(Color.LightBlue, f.DataGridView1(3, 3).Style.BackColor)
+        Assert.Equal(Color.White, f.DataGridView1(3, 1).Style.BackColor)
+    End Sub
+
+    <Fact>
+    Public Sub AnalysisFollowsFilters()
+        Dim f As frm00Main = ShowRace()
+        ' Default (all runs): the average skips empty and unfinished runs; the 1600m column is the 5th of nine.
+        Assert.Equal(60.0, CDbl(f.gridBunseki(7, 2).Value))
+        Assert.Equal("1600m", f.gridBunsekiT.Columns(8).HeaderText)
+        Assert.Equal(F_time(94.2F), f.gridBunsekiT(8, 1).Value)
+        Assert.Equal(F_time(96.5F), f.gridBunsekiT(8, 2).Value)
+
+        f.cmbSiba.SelectedItem = "D"
+        Handler(f, "Button3_Click", EventArgs.Empty)
+        Assert.Equal(0.0, CDbl(f.gridBunseki(7, 0).Value))
+        Assert.Equal(60.0, CDbl(f.gridBunseki(7, 2).Value))
+
+        f.cmbKikanT.SelectedItem = "3ヶ月以内"
+        Handler(f, "Button2_Click_1", EventArgs.Empty)
+        Assert.Equal(F_time(94.0F), f.gridBunsekiT(8, 0).Value)
+        Assert.Equal("", f.gridBunsekiT(8, 2).Value)
+    End Sub
+End Class
