@@ -10,7 +10,7 @@ Public Class GridTests
 
     ' 3 runners, 東京 芝1600 on 2024/05/26. Runners 1 and 2 met in 東京11R of 2024/04/28; runner 2 did
     ' not finish (time 0, index 0) a 芝1600 at 中山; runner 3 ran once, on dirt, 98 days before.
-    Private Shared Function ShowRace() As frm00Main
+    Friend Shared Function ShowRace() As frm00Main
         setRedim(18, lngMaxRireki)
         R_tousuu = 3
         R_date = #5/26/2024#

@@ -10,4 +10,45 @@ Friend Module TestApp
         Module6.appFolderCheck()
         Return Module5.F_appPath()
     End Function
+
+    ''' <summary>
+    ''' Runs the action while a timer answers each modal window that opens, in order: a DialogResult closes
+    ''' it with that result; a String is typed as the file name of a file dialog, which is then accepted.
+    ''' Returns the texts of the message boxes seen.
+    ''' </summary>
+    Public Function Answering(ByVal action As Action, ByVal ParamArray answers() As Object) As List(Of String)
+        Dim queue As New Queue(Of Object)(answers)
+        Dim seen As New List(Of String)
+        Dim t As New Timer With {.Interval = 100}
+        AddHandler t.Tick, Sub()
+                               For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
+                                   If f.Modal AndAlso f.Visible AndAlso queue.Count > 0 Then
+                                       Dim text = f.GetType.GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                                       If text IsNot Nothing Then seen.Add(CStr(text.GetValue(f)))
+                                       Dim answer As Object = queue.Dequeue()
+                                       If TypeOf answer Is String Then
+                                           f.Controls.OfType(Of ComboBox).First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = CStr(answer)
+                                           CType(f.AcceptButton, Button).PerformClick()
+                                       Else
+                                           f.DialogResult = CType(answer, DialogResult)
+                                       End If
+                                       Exit For
+                                   End If
+                               Next
+                           End Sub
+        t.Start()
+        Try
+            action()
+        Finally
+            t.Stop()
+            t.Dispose()
+        End Try
+        Assert.Equal(0, queue.Count)
+        Return seen
+    End Function
+
+    ''' <summary>Calls one of the main form's own event handlers, as the click on its control does.</summary>
+    Public Sub Handler(ByVal f As frm00Main, ByVal name As String, ByVal e As EventArgs)
+        GetType(frm00Main).GetMethod(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, {f, e})
+    End Sub
 End Module
