@@ -191,13 +191,14 @@ Module Module6
             Try
                 System.IO.Directory.CreateDirectory(F_appPath())
                 System.Threading.Thread.Sleep(1000)
-                My.Computer.FileSystem.CopyFile( _
+                ' Mono's My.Computer.FileSystem.CopyFile(.., UIOption, UICancelOption) copies a directory; FileIO's copies the file
+                FileIO.FileSystem.CopyFile( _
                         F_myPath() & "\narbase.dat", _
                         F_appPath() & "\narbase.dat", _
                         Microsoft.VisualBasic.FileIO.UIOption.OnlyErrorDialogs, _
                         Microsoft.VisualBasic.FileIO.UICancelOption.DoNothing)
-                My.Computer.FileSystem.CopyFile(F_myPath() & "\JraVanDB.mdb", F_appPath() & "\JraVanDB.mdb", Microsoft.VisualBasic.FileIO.UIOption.OnlyErrorDialogs, Microsoft.VisualBasic.FileIO.UICancelOption.DoNothing)
-                My.Computer.FileSystem.CopyFile(F_myPath() & "\kaisai.mdb", F_appPath() & "\kaisai.mdb", Microsoft.VisualBasic.FileIO.UIOption.OnlyErrorDialogs, Microsoft.VisualBasic.FileIO.UICancelOption.DoNothing)
+                FileIO.FileSystem.CopyFile(F_myPath() & "\JraVanDB.mdb", F_appPath() & "\JraVanDB.mdb", Microsoft.VisualBasic.FileIO.UIOption.OnlyErrorDialogs, Microsoft.VisualBasic.FileIO.UICancelOption.DoNothing)
+                FileIO.FileSystem.CopyFile(F_myPath() & "\kaisai.mdb", F_appPath() & "\kaisai.mdb", Microsoft.VisualBasic.FileIO.UIOption.OnlyErrorDialogs, Microsoft.VisualBasic.FileIO.UICancelOption.DoNothing)
                 System.Threading.Thread.Sleep(1000)
             Catch ex As System.Exception
                 MsgBox("ファイルコピーエラー")
