@@ -92,8 +92,8 @@ Module Module18
 
         Dim ix02 As Long
         Dim strTarget, tarShop, FileCp, strPdfFile As String
-        tarDirectori = Mid(F_myPath, 1, 1) & ":\VB\JraSpAnalyzerGOLD\認証"
-        strTarget = "C:\VB\Shop"
+        tarDirectori = F_kanriDrive() & "\VB\JraSpAnalyzerGOLD\認証"
+        strTarget = F_kanriDrive() & "\VB\Shop"
         tarDate = frm02Kanri.TextBox1.Text
         strYoubi = F_chengeYoubi(tarDate)
         strTarDate = tarDirectori & Format(tarDate, "yyMMdd")
@@ -245,11 +245,11 @@ Module Module18
         strTarget02 = strTarget & "\pdfJra\IconJRA.jpeg"
         My.Computer.FileSystem.CopyFile(strSource, strTarget02, Microsoft.VisualBasic.FileIO.UIOption.OnlyErrorDialogs, Microsoft.VisualBasic.FileIO.UICancelOption.DoNothing)
 
-        Dim sw01 As New StreamWriter("C:\VB\Shop\TwitterZenba\ZenbaOut.txt", False, System.Text.Encoding.GetEncoding("UTF-8"))
+        Dim sw01 As New StreamWriter(F_kanriDrive() & "\VB\Shop\TwitterZenba\ZenbaOut.txt", False, System.Text.Encoding.GetEncoding("UTF-8"))
         sw01.WriteLine(strJyo)
         sw01.WriteLine()
         sw01.Close()
-        sw01 = New StreamWriter("C:\VB\Shop\pdfJra\ListZyo.txt", False, System.Text.Encoding.GetEncoding("UTF-8"))
+        sw01 = New StreamWriter(F_kanriDrive() & "\VB\Shop\pdfJra\ListZyo.txt", False, System.Text.Encoding.GetEncoding("UTF-8"))
         sw01.WriteLine(strJyo)
         sw01.WriteLine()
         sw01.Close()
@@ -270,7 +270,7 @@ Module Module18
 
         ' dbCon01 is the shared connection. It is reopened on this database and closed at the end
         ' so the next ADO_dbOpen starts fresh.
-        ADO_dbOpen(1, "C:\VB\JraSpAnalyzerGOLD\DB\JraRana.mdb", "")
+        ADO_dbOpen(1, F_kanriDrive() & "\VB\JraSpAnalyzerGOLD\DB\JraRana.mdb", "")
         strSQL = "SELECT * FROM T_Rana"
         strSQL = strSQL & " WHERE R_code = ?"
         cmd01.ActiveConnection = dbCon01
@@ -554,7 +554,7 @@ Module Module18
             If strIndex(row - 1, 1) <> strIndex(row, 1) Then
                 Dim pdfFile As String
                 Dim strPdfLink As String
-                Dim strDirePDF As String = "C:\VB\JraSpAnalyzerGOLD\認証\"
+                Dim strDirePDF As String = F_kanriDrive() & "\VB\JraSpAnalyzerGOLD\認証\"
                 Select Case strIndex(row, 1)
                     Case "Ｊ札幌"
                         pdfFile = "Jsaxtuporo"

@@ -11,8 +11,8 @@ Module Module22
     ''' </summary>
     Sub pdfZyoCreat(ByVal tarDate As Date, ByVal tarZyo As String, ByVal tarRno As Integer, _
                     ByVal zyunkaiNo As Integer, ByVal startNo As Integer)
-        Dim dbDirectory As String = "C:\VB\JraSpAnalyzerGOLD\認証\"
-        Dim shopDirectory As String = "C:\VB\Shop"
+        Dim dbDirectory As String = F_kanriDrive() & "\VB\JraSpAnalyzerGOLD\認証\"
+        Dim shopDirectory As String = F_kanriDrive() & "\VB\Shop"
         Dim RR As Integer
         Dim zFileName As String
         zFileName = ""
@@ -56,7 +56,7 @@ Module Module22
         doc.AddAuthor("サンプル作者")
         doc.Open()
         'タイトルフォント
-        Dim ggg1 As New Font(BaseFont.CreateFont("c:\windows\fonts\msgothic.ttc,0", _
+        Dim ggg1 As New Font(BaseFont.CreateFont(F_kanriDrive() & "\windows\fonts\msgothic.ttc,0", _
                                                  "Identity-H", BaseFont.EMBEDDED), 18)
         doc.NewPage()
 
@@ -114,7 +114,7 @@ Module Module22
         doc.Add(tbl)
         ' Both fonts use face 0 of the msgothic collection with Identity-H and embedding so the
         ' Japanese text renders. The Windows font file must be present.
-        Dim ggg2 As New Font(BaseFont.CreateFont("c:\windows\fonts\msgothic.ttc,0", _
+        Dim ggg2 As New Font(BaseFont.CreateFont(F_kanriDrive() & "\windows\fonts\msgothic.ttc,0", _
                                                  "Identity-H", BaseFont.EMBEDDED), 14)
         doc.Add(New Paragraph("", ggg2))
         doc.Add(New Paragraph("□グラフ凡例", ggg2))

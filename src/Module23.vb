@@ -1,10 +1,10 @@
 Module Module23
     ''' <summary>
-    ''' The drive letter is taken from the first character of F_myPath().
+    ''' The drive is F_kanriDrive().
     ''' </summary>
-    Private strJarFolder As String = Mid(F_myPath(), 1, 1) & ":\VB\jraSpGraphDataLab\Picture\"            'JRA-VAN用pdf
+    Private strJarFolder As String = F_kanriDrive() & "\VB\jraSpGraphDataLab\Picture\"            'JRA-VAN用pdf
 
-    Private strPdfFolder As String = Mid(F_myPath(), 1, 1) & ":\VB\NarTipsterGOLD\PDF_JRA\"
+    Private strPdfFolder As String = F_kanriDrive() & "\VB\NarTipsterGOLD\PDF_JRA\"
     ''' <summary>
     ''' Index 0 is never filled because readKaisai starts at 1, so up to 50 race lines fit.
     ''' </summary>

@@ -4,8 +4,8 @@ Imports iTextSharp.text.pdf
 
 Module Module24
 
-    Private strJarFolder As String = "C:\VB\JraSpAnalyzerGOLD\認証\PDF\出力\"            'JRA-VAN用pdf
-    Private strPdfFolder As String = "C:\VB\JraSpAnalyzerGOLD\認証\PDF\"
+    Private strJarFolder As String = F_kanriDrive() & "\VB\JraSpAnalyzerGOLD\認証\PDF\出力\"            'JRA-VAN用pdf
+    Private strPdfFolder As String = F_kanriDrive() & "\VB\JraSpAnalyzerGOLD\認証\PDF\"
     Private strKaiZyo(50) As String
     Private intRno(50) As Integer
     Private intRtousuu(50) As Integer
@@ -44,7 +44,7 @@ Module Module24
         doc.Open()
 
         'フォントの作成
-        myFont = New iTextSharp.text.Font(BaseFont.CreateFont("c:\windows\fonts\msgothic.ttc,0", BaseFont.IDENTITY_H, BaseFont.EMBEDDED), 18)
+        myFont = New iTextSharp.text.Font(BaseFont.CreateFont(F_kanriDrive() & "\windows\fonts\msgothic.ttc,0", BaseFont.IDENTITY_H, BaseFont.EMBEDDED), 18)
 
         '======================================================ページ１
 
@@ -93,12 +93,12 @@ Module Module24
 
         ' This is the same font at 14 points. ",0" picks the first face in msgothic.ttc, and
         ' IDENTITY_H with EMBEDDED carries the Japanese glyphs inside the file.
-        myFont = New iTextSharp.text.Font(BaseFont.CreateFont("c:\windows\fonts\msgothic.ttc,0", BaseFont.IDENTITY_H, BaseFont.EMBEDDED), 14)
+        myFont = New iTextSharp.text.Font(BaseFont.CreateFont(F_kanriDrive() & "\windows\fonts\msgothic.ttc,0", BaseFont.IDENTITY_H, BaseFont.EMBEDDED), 14)
         ' An empty paragraph adds space between the table and the legend.
         doc.Add(New Paragraph("", myFont))
         doc.Add(New Paragraph("□グラフ凡例", myFont))
 
-        yoby = Mid(F_myPath(), 1, 1) & ":\VB\NarTipsterGOLD\PDF\graphMoto.jpg"
+        yoby = F_kanriDrive() & "\VB\NarTipsterGOLD\PDF\graphMoto.jpg"
 
         img = Image.GetInstance(yoby)
         img.ScalePercent(70)

@@ -34,7 +34,7 @@ Module Module28
 	
 	Private Sub writeRaceData()
 		Call ADO_dbOpen(1, F_appPath() & "\JraVanDB.mdb", "")
-        Call ADO_dbOpen(2, "C:\VB\JraSpAnalyzerGOLD\DB\jra_data.mdb", "")
+        Call ADO_dbOpen(2, F_kanriDrive() & "\VB\JraSpAnalyzerGOLD\DB\jra_data.mdb", "")
 		
 		strSQL = "SELECT * FROM RACE"
 		strSQL = strSQL & " WHERE DataKubun <> '1'"
@@ -177,7 +177,7 @@ Module Module28
 	End Sub
 	
 	Private Sub calRtime()
-        Call ADO_dbOpen(1, "C:\VB\JraSpAnalyzerGOLD\DB\jra_data.mdb", "")
+        Call ADO_dbOpen(1, F_kanriDrive() & "\VB\JraSpAnalyzerGOLD\DB\jra_data.mdb", "")
 		Call ADO_dbOpen(2, F_appPath() & "\JraVanDB.mdb", "")
 		
 		Dim tarYEARAft As Date
@@ -244,8 +244,8 @@ Module Module28
 	End Sub
 	
 	Private Sub calRsisuu()
-        Call ADO_dbOpen(1, "C:\VB\JraSpAnalyzerGOLD\DB\jra_data.mdb", "")
-		Call ADO_dbOpen(2, "C:\VB\NarTipsterGOLD\DB\motofile.mdb", "YOUR_DB_PASSWORD")
+        Call ADO_dbOpen(1, F_kanriDrive() & "\VB\JraSpAnalyzerGOLD\DB\jra_data.mdb", "")
+		Call ADO_dbOpen(2, F_kanriDrive() & "\VB\NarTipsterGOLD\DB\motofile.mdb", "YOUR_DB_PASSWORD")
 		
 		Dim tarYEARAft As Date
 		Dim tarYEARBef As Date
@@ -296,7 +296,7 @@ Module Module28
 	
 	Private Sub writeDateToTsisuu()
         Call ADO_dbOpen(1, F_appPath() & "\JraVanDB.mdb", "")
-		Call ADO_dbOpen(2, "C:\VB\NarTipsterGOLD\DB\motofile.mdb", "YOUR_DB_PASSWORD")
+		Call ADO_dbOpen(2, F_kanriDrive() & "\VB\NarTipsterGOLD\DB\motofile.mdb", "YOUR_DB_PASSWORD")
 		
 		strSQL = "SELECT * FROM SCHEDULE"
 		strSQL = strSQL & " WHERE Year = '" & tarYEAR & "'"
@@ -350,8 +350,8 @@ Module Module28
 	End Sub
 	
 	Private Sub calTsisuu()
-        Call ADO_dbOpen(1, "C:\VB\NarTipsterGOLD\DB\motofile.mdb", "YOUR_DB_PASSWORD")
-        Call ADO_dbOpen(2, "C:\VB\JraSpAnalyzerGOLD\DB\jra_data.mdb", "")
+        Call ADO_dbOpen(1, F_kanriDrive() & "\VB\NarTipsterGOLD\DB\motofile.mdb", "YOUR_DB_PASSWORD")
+        Call ADO_dbOpen(2, F_kanriDrive() & "\VB\JraSpAnalyzerGOLD\DB\jra_data.mdb", "")
 
         Dim tarYEARAft As Date
         Dim tarYEARBef As Date
@@ -433,9 +433,9 @@ Module Module28
     End Sub
 	
 	Private Sub ComCreateFile()
-        Call ADO_dbOpen(1, "C:\VB\NarTipsterGOLD\DB\motofile.mdb", "YOUR_DB_PASSWORD")
+        Call ADO_dbOpen(1, F_kanriDrive() & "\VB\NarTipsterGOLD\DB\motofile.mdb", "YOUR_DB_PASSWORD")
         Dim strMyDrive As String
-        strMyDrive = Mid(F_myPath(), 1, 1) & ":\VB\NarTipsterGOLD\DB\motofile.mdb"
+        strMyDrive = F_kanriDrive() & "\VB\NarTipsterGOLD\DB\motofile.mdb"
 		
 		strSQL = "SELECT * FROM version "
 		dbRs02.Open(strSQL, dbCon01, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
@@ -447,7 +447,7 @@ Module Module28
 		
 		' The copy's name carries the run's yyMMdd and overwrite is on, so a second run on the
 		' same day replaces that day's file.
-		System.IO.File.Copy(strMyDrive, Mid(F_myPath(), 1, 1) & ":\VB\NarTipsterGOLD\情報ファイル\" & "GOLD" & "情報ファイル" & Format(Now, "yyMMdd") & ".nar", True)
+		System.IO.File.Copy(strMyDrive, F_kanriDrive() & "\VB\NarTipsterGOLD\情報ファイル\" & "GOLD" & "情報ファイル" & Format(Now, "yyMMdd") & ".nar", True)
 		dbCon01.Close()
 	End Sub
 	

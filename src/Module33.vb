@@ -26,26 +26,26 @@ Module Module33
         FooBukidasi = Format(R_date, "yyMMdd") & F_convertZyoJRA(R_zyo)
         outFileName = FooBukidasi & ".pdf"
 
-        IO.Directory.CreateDirectory("C:\VB\JraSpAnalyzerGOLD\認証\PDF")
-        IO.Directory.CreateDirectory("C:\VB\JraSpAnalyzerGOLD\認証\PDF\出力")
+        IO.Directory.CreateDirectory(F_kanriDrive() & "\VB\JraSpAnalyzerGOLD\認証\PDF")
+        IO.Directory.CreateDirectory(F_kanriDrive() & "\VB\JraSpAnalyzerGOLD\認証\PDF\出力")
 
         ' Dir returns the first matching file name or an empty string, so the folder is emptied
         ' only when it holds a file; files of an earlier race, such as a second graph page, then
         ' don't sit beside this race's images.
-        intMax = Dir("C:\VB\JraSpAnalyzerGOLD\認証\PDF\出力\*.*")
+        intMax = Dir(F_kanriDrive() & "\VB\JraSpAnalyzerGOLD\認証\PDF\出力\*.*")
         If Len(intMax) > 1 Then
-            Kill("C:\VB\JraSpAnalyzerGOLD\認証\PDF\出力\*.*")
+            Kill(F_kanriDrive() & "\VB\JraSpAnalyzerGOLD\認証\PDF\出力\*.*")
         End If
 
         'PDFの画像を作る(３）
-        outJpegBacyu("C:\VB\JraSpAnalyzerGOLD\認証\PDF\出力\bacyu" & Format(R_no, "00") & ".jpg")
+        outJpegBacyu(F_kanriDrive() & "\VB\JraSpAnalyzerGOLD\認証\PDF\出力\bacyu" & Format(R_no, "00") & ".jpg")
 
         '馬場図
-        drawAllGraph02("C:\VB\JraSpAnalyzerGOLD\認証\PDF\出力\graph" & Format(R_no, "00") & ".jpg", 1)
+        drawAllGraph02(F_kanriDrive() & "\VB\JraSpAnalyzerGOLD\認証\PDF\出力\graph" & Format(R_no, "00") & ".jpg", 1)
 
         ' A second graph image is made only for fields of more than 9 runners.
         If R_tousuu > 9 Then
-            drawAllGraph02("C:\VB\JraSpAnalyzerGOLD\認証\PDF\出力\graph" & Format(R_no, "00") & "-2.jpg", 2)
+            drawAllGraph02(F_kanriDrive() & "\VB\JraSpAnalyzerGOLD\認証\PDF\出力\graph" & Format(R_no, "00") & "-2.jpg", 2)
 
         End If
 
@@ -92,8 +92,8 @@ Module Module33
 
         ' The PDF published on the site is the dated "-LastR.pdf" file, copied under the name
         ' FooBukidasi.pdf so it matches the link written below.
-        tarFile = "C:\VB\JraSpAnalyzerGOLD\認証\" & Format(R_date, "yyMMdd") & "\" & FooFolderName & Format(R_date, "yyMMdd") & "-LastR.pdf"
-        strFile = "C:\VB\NewHP\freejra\" & outFileName
+        tarFile = F_kanriDrive() & "\VB\JraSpAnalyzerGOLD\認証\" & Format(R_date, "yyMMdd") & "\" & FooFolderName & Format(R_date, "yyMMdd") & "-LastR.pdf"
+        strFile = F_kanriDrive() & "\VB\NewHP\freejra\" & outFileName
 
         My.Computer.FileSystem.CopyFile( _
     tarFile, strFile, _
@@ -124,7 +124,7 @@ Module Module33
         Dim FooMoto1 As String
 
 
-        Using srK As New StreamReader("C:\VB\Shop\motoTxt\freeMotoIndex04.txt", System.Text.Encoding.Default)       'モトファイル読み込み
+        Using srK As New StreamReader(F_kanriDrive() & "\VB\Shop\motoTxt\freeMotoIndex04.txt", System.Text.Encoding.Default)       'モトファイル読み込み
             Do Until srK.EndOfStream = True
 
                 FooMoto1 = srK.ReadLine()
@@ -138,7 +138,7 @@ Module Module33
         ' The file is written as UTF-16 with a byte order mark but read back with
         ' Encoding.Default; the readers detect the mark, so the text decodes correctly only while
         ' the mark is there.
-        Dim swKI As New StreamWriter("C:\VB\Shop\motoTxt\freeMotoIndex04.txt", False, System.Text.Encoding.GetEncoding("Unicode"))
+        Dim swKI As New StreamWriter(F_kanriDrive() & "\VB\Shop\motoTxt\freeMotoIndex04.txt", False, System.Text.Encoding.GetEncoding("Unicode"))
 
         ' FooK already starts with a line break and an empty line is written after it, so each run
         ' adds blank lines to the file.
@@ -156,7 +156,7 @@ Module Module33
 
         strAll = ""
 
-        Using sr2 As New StreamReader("C:\VB\Shop\motoTxt\freeMotoIndex01.txt", System.Text.Encoding.Default)       'モトファイル読み込み
+        Using sr2 As New StreamReader(F_kanriDrive() & "\VB\Shop\motoTxt\freeMotoIndex01.txt", System.Text.Encoding.Default)       'モトファイル読み込み
             Do Until sr2.EndOfStream = True
 
                 FooM1 = sr2.ReadLine()
@@ -164,7 +164,7 @@ Module Module33
             Loop
         End Using
 
-        Using sr1S As New StreamReader("C:\VB\Shop\motoTxt\freeMotoIndex02.txt", System.Text.Encoding.Default)       'モトファイル読み込み
+        Using sr1S As New StreamReader(F_kanriDrive() & "\VB\Shop\motoTxt\freeMotoIndex02.txt", System.Text.Encoding.Default)       'モトファイル読み込み
             Do Until sr1S.EndOfStream = True
 
                 FooM1 = sr1S.ReadLine()
@@ -173,7 +173,7 @@ Module Module33
         End Using
 
 
-        Using sr1c As New StreamReader("C:\VB\Shop\motoTxt\freeMotoIndex03.txt", System.Text.Encoding.Default)       'モトファイル読み込み
+        Using sr1c As New StreamReader(F_kanriDrive() & "\VB\Shop\motoTxt\freeMotoIndex03.txt", System.Text.Encoding.Default)       'モトファイル読み込み
             Do Until sr1c.EndOfStream = True
 
                 FooM1 = sr1c.ReadLine()
@@ -183,7 +183,7 @@ Module Module33
 
         ' Part 04 is read after it was rewritten above, so the page already holds this race's
         ' entry; the parts are joined in the order 01, 02, 03, 04.
-        Using sr3 As New StreamReader("C:\VB\Shop\motoTxt\freeMotoIndex04.txt", System.Text.Encoding.Default)       'モトファイル読み込み
+        Using sr3 As New StreamReader(F_kanriDrive() & "\VB\Shop\motoTxt\freeMotoIndex04.txt", System.Text.Encoding.Default)       'モトファイル読み込み
             Do Until sr3.EndOfStream = True
 
                 FooM1 = sr3.ReadLine()
@@ -191,15 +191,15 @@ Module Module33
             Loop
         End Using
         '書き込み処理
-        Dim CgiHtml As StreamWriter = New StreamWriter("C:\VB\NewHP\free.html", False, System.Text.Encoding.GetEncoding("UTF-8"))
+        Dim CgiHtml As StreamWriter = New StreamWriter(F_kanriDrive() & "\VB\NewHP\free.html", False, System.Text.Encoding.GetEncoding("UTF-8"))
         CgiHtml.WriteLine(strAll)
 
         CgiHtml.WriteLine()
         CgiHtml.Close()
 
         '------------------- twitter，インスタグラムメッセージ-------------
-        DeleteFolder("C:\VB\Shop\TwitterZenba")
-        IO.Directory.CreateDirectory("C:\VB\Shop\TwitterZenba")    '通常見込みフォルダ
+        DeleteFolder(F_kanriDrive() & "\VB\Shop\TwitterZenba")
+        IO.Directory.CreateDirectory(F_kanriDrive() & "\VB\Shop\TwitterZenba")    '通常見込みフォルダ
 
         'まとめる文字列の読み込み
         Dim FooZ1 As String
@@ -208,7 +208,7 @@ Module Module33
 
         strAll = ""
 
-        Using sr1Z As New StreamReader("C:\VB\Shop\motoTxt\zyuusyouTwitterMoto.txt", System.Text.Encoding.Default)       'モトファイル読み込み
+        Using sr1Z As New StreamReader(F_kanriDrive() & "\VB\Shop\motoTxt\zyuusyouTwitterMoto.txt", System.Text.Encoding.Default)       'モトファイル読み込み
             Do Until sr1Z.EndOfStream = True
 
                 FooZ1 = sr1Z.ReadLine()
@@ -225,7 +225,7 @@ Module Module33
         strAll = Replace(strAll, "R_no", R_no & "R", 1, -1)
 
         '書き込み処理
-        Dim CgiZenba As StreamWriter = New StreamWriter("C:\VB\Shop\TwitterZenba\ZenbaOut.txt", False, System.Text.Encoding.GetEncoding("UTF-8"))
+        Dim CgiZenba As StreamWriter = New StreamWriter(F_kanriDrive() & "\VB\Shop\TwitterZenba\ZenbaOut.txt", False, System.Text.Encoding.GetEncoding("UTF-8"))
         CgiZenba.WriteLine(strAll)
         CgiZenba.WriteLine()
         CgiZenba.Close()
@@ -234,14 +234,14 @@ Module Module33
         ' modTwitterZenba deletes every file in TwitterZenba and rewrites ZenbaOut.txt, so this
         ' copy in Temp is what keeps the text built above and lets it be put in front of the new
         ' ZenbaOut.txt further down.
-        CgiZenba = New StreamWriter("C:\VB\Shop\Temp\TempFreePDF.txt", False, System.Text.Encoding.GetEncoding("UTF-8"))
+        CgiZenba = New StreamWriter(F_kanriDrive() & "\VB\Shop\Temp\TempFreePDF.txt", False, System.Text.Encoding.GetEncoding("UTF-8"))
         CgiZenba.WriteLine(strAll)
 
         CgiZenba.WriteLine()
         CgiZenba.Close()
 
-        tarFile = "C:\VB\NewHP\images\softjra.jpg"
-        strFile = "C:\VB\Shop\TwitterZenba\soft.jpg"
+        tarFile = F_kanriDrive() & "\VB\NewHP\images\softjra.jpg"
+        strFile = F_kanriDrive() & "\VB\Shop\TwitterZenba\soft.jpg"
         My.Computer.FileSystem.CopyFile( _
     tarFile, strFile, _
     Microsoft.VisualBasic.FileIO.UIOption.OnlyErrorDialogs, _
@@ -254,7 +254,7 @@ Module Module33
         Dim Foo2 As String
         Dim Foo3 As String
         Foo3 = ""
-        Using sr1 As New StreamReader("C:\VB\Shop\Temp\TempFreePDF.txt", System.Text.Encoding.Default)       'ランク馬が読み込む
+        Using sr1 As New StreamReader(F_kanriDrive() & "\VB\Shop\Temp\TempFreePDF.txt", System.Text.Encoding.Default)       'ランク馬が読み込む
             Do Until sr1.EndOfStream = True
                 Foo1 = sr1.ReadLine()
                 Foo3 = Foo3 & vbNewLine & Foo1
@@ -262,7 +262,7 @@ Module Module33
         End Using
 
         Foo2 = ""
-        Using sr1 As New StreamReader("C:\VB\Shop\TwitterZenba\ZenbaOut.txt", System.Text.Encoding.Default)       'ランク馬が読み込む
+        Using sr1 As New StreamReader(F_kanriDrive() & "\VB\Shop\TwitterZenba\ZenbaOut.txt", System.Text.Encoding.Default)       'ランク馬が読み込む
             Do Until sr1.EndOfStream = True
                 Foo1 = sr1.ReadLine()
                 Foo2 = Foo2 & vbNewLine & Foo1
@@ -275,7 +275,7 @@ Module Module33
 
 
         '書き込み処理
-        CgiHtml = New StreamWriter("C:\VB\Shop\TwitterZenba\ZenbaOut.txt", False, System.Text.Encoding.GetEncoding("UTF-8"))
+        CgiHtml = New StreamWriter(F_kanriDrive() & "\VB\Shop\TwitterZenba\ZenbaOut.txt", False, System.Text.Encoding.GetEncoding("UTF-8"))
         CgiHtml.WriteLine(strAll)
         CgiHtml.WriteLine()
         CgiHtml.Close()
@@ -283,8 +283,8 @@ Module Module33
 
         ' The first soft.jpg copy is removed when modTwitterZenba clears the folder, so it has to
         ' be copied again after that call.
-        tarFile = "C:\VB\NewHP\images\softjra.jpg"
-        strFile = "C:\VB\Shop\TwitterZenba\soft.jpg"
+        tarFile = F_kanriDrive() & "\VB\NewHP\images\softjra.jpg"
+        strFile = F_kanriDrive() & "\VB\Shop\TwitterZenba\soft.jpg"
 
         My.Computer.FileSystem.CopyFile( _
     tarFile, strFile, _
@@ -345,8 +345,8 @@ Module Module33
 
         ' Clearing stops screenshots with an earlier race's horse numbers from staying beside this
         ' race's files. It also removes soft.jpg and ZenbaOut.txt written by FreeWeb.
-        DeleteFolder("C:\VB\Shop\TwitterZenba")
-        IO.Directory.CreateDirectory("C:\VB\Shop\TwitterZenba")    '通常見込みフォルダ
+        DeleteFolder(F_kanriDrive() & "\VB\Shop\TwitterZenba")
+        IO.Directory.CreateDirectory(F_kanriDrive() & "\VB\Shop\TwitterZenba")    '通常見込みフォルダ
         '----------------------------------------------------------
 
         '勝ちユニーク予想システムの馬番を返す
@@ -367,7 +367,7 @@ Module Module33
         frm00Main.tab01.SelectedIndex = 2
         ' The leading number in each file name fixes the order when listed by name: index screen,
         ' then marks ◎ ○ ▲ △ × ★ ☆, then one file per runner.
-        outForm01MainToJpeg("C:\VB\Shop\TwitterZenba\01-00sisuu")
+        outForm01MainToJpeg(F_kanriDrive() & "\VB\Shop\TwitterZenba\01-00sisuu")
 
         'guraph
         frm00Main.tab01.SelectedIndex = 1
@@ -378,36 +378,36 @@ Module Module33
             Select Case sirusi(J)
 
                 Case "◎"
-                    outForm01MainToJpeg("C:\VB\Shop\TwitterZenba\02-15guraph" & J)
+                    outForm01MainToJpeg(F_kanriDrive() & "\VB\Shop\TwitterZenba\02-15guraph" & J)
                 Case "○"
-                    outForm01MainToJpeg("C:\VB\Shop\TwitterZenba\03-30guraph" & J)
+                    outForm01MainToJpeg(F_kanriDrive() & "\VB\Shop\TwitterZenba\03-30guraph" & J)
                 Case "▲"
-                    outForm01MainToJpeg("C:\VB\Shop\TwitterZenba\04-45guraph" & J)
+                    outForm01MainToJpeg(F_kanriDrive() & "\VB\Shop\TwitterZenba\04-45guraph" & J)
                 Case "△"
-                    outForm01MainToJpeg("C:\VB\Shop\TwitterZenba\05-00guraph" & J)
+                    outForm01MainToJpeg(F_kanriDrive() & "\VB\Shop\TwitterZenba\05-00guraph" & J)
                 Case "×"
-                    outForm01MainToJpeg("C:\VB\Shop\TwitterZenba\06-15guraph" & J)
+                    outForm01MainToJpeg(F_kanriDrive() & "\VB\Shop\TwitterZenba\06-15guraph" & J)
                 Case "★"
-                    outForm01MainToJpeg("C:\VB\Shop\TwitterZenba\07-30guraph" & J)
+                    outForm01MainToJpeg(F_kanriDrive() & "\VB\Shop\TwitterZenba\07-30guraph" & J)
                 Case "☆"
-                    outForm01MainToJpeg("C:\VB\Shop\TwitterZenba\08-45guraph" & J)
+                    outForm01MainToJpeg(F_kanriDrive() & "\VB\Shop\TwitterZenba\08-45guraph" & J)
             End Select
 
             ' Suffixes cycle every six runners; horse 7 gives "10-7-10guraph7.jpg". A horse
             ' numbered above 18 gets no file from this block.
             Select Case J    '-----------１〜５で対戦馬
                 Case 1, 7, 13
-                    outForm01MainToJpeg("C:\VB\Shop\TwitterZenba\10-" & J & "-10guraph" & J)
+                    outForm01MainToJpeg(F_kanriDrive() & "\VB\Shop\TwitterZenba\10-" & J & "-10guraph" & J)
                 Case 2, 8, 14
-                    outForm01MainToJpeg("C:\VB\Shop\TwitterZenba\10-" & J & "-20guraph" & J)
+                    outForm01MainToJpeg(F_kanriDrive() & "\VB\Shop\TwitterZenba\10-" & J & "-20guraph" & J)
                 Case 3, 9, 15
-                    outForm01MainToJpeg("C:\VB\Shop\TwitterZenba\10-" & J & "-30guraph" & J)
+                    outForm01MainToJpeg(F_kanriDrive() & "\VB\Shop\TwitterZenba\10-" & J & "-30guraph" & J)
                 Case 4, 10, 16
-                    outForm01MainToJpeg("C:\VB\Shop\TwitterZenba\10-" & J & "-40guraph" & J)
+                    outForm01MainToJpeg(F_kanriDrive() & "\VB\Shop\TwitterZenba\10-" & J & "-40guraph" & J)
                 Case 5, 11, 17
-                    outForm01MainToJpeg("C:\VB\Shop\TwitterZenba\10-" & J & "-50guraph" & J)
+                    outForm01MainToJpeg(F_kanriDrive() & "\VB\Shop\TwitterZenba\10-" & J & "-50guraph" & J)
                 Case 6, 12, 18
-                    outForm01MainToJpeg("C:\VB\Shop\TwitterZenba\10-" & J & "-00guraph" & J)
+                    outForm01MainToJpeg(F_kanriDrive() & "\VB\Shop\TwitterZenba\10-" & J & "-00guraph" & J)
             End Select
         Next J
         '-----------------------------------------------
@@ -433,7 +433,7 @@ Module Module33
 
         '-------------------------------------------------------
 
-        Using srTW As New StreamReader("C:\VB\Shop\motoTxt\JraTwitterMotoZen.txt", System.Text.Encoding.Default)       'ランク馬が読み込む
+        Using srTW As New StreamReader(F_kanriDrive() & "\VB\Shop\motoTxt\JraTwitterMotoZen.txt", System.Text.Encoding.Default)       'ランク馬が読み込む
             Do Until srTW.EndOfStream = True
                 FooMjyo = srTW.ReadLine()
                 strAll = strAll & vbNewLine & FooMjyo
@@ -514,7 +514,7 @@ Module Module33
 
         Next i
 
-        Dim CgiTwitter As StreamWriter = New StreamWriter("C:\VB\Shop\TwitterZenba\ZenbaOut.txt", False, System.Text.Encoding.GetEncoding("UTF-8"))
+        Dim CgiTwitter As StreamWriter = New StreamWriter(F_kanriDrive() & "\VB\Shop\TwitterZenba\ZenbaOut.txt", False, System.Text.Encoding.GetEncoding("UTF-8"))
         CgiTwitter.WriteLine(strAll)
 
         CgiTwitter.WriteLine()
@@ -522,7 +522,7 @@ Module Module33
         '---------------------------------------------------------------------------------
 
         strAll = ""
-        Using srTW2 As New StreamReader("C:\VB\Shop\motoTxt\JraInstagramMotoZen.txt", System.Text.Encoding.Default)       'ランク馬が読み込む
+        Using srTW2 As New StreamReader(F_kanriDrive() & "\VB\Shop\motoTxt\JraInstagramMotoZen.txt", System.Text.Encoding.Default)       'ランク馬が読み込む
             Do Until srTW2.EndOfStream = True
                 FooMjyo = srTW2.ReadLine()
                 strAll = strAll & vbNewLine & FooMjyo
@@ -555,7 +555,7 @@ Module Module33
         strAll = Replace(strAll, "raceName", R_name, 1, -1)       'keibazyo
         strAll = Replace(strAll, "Ｊ", "", 1, -1)       'Jyu
 
-        Dim CgiInst As StreamWriter = New StreamWriter("C:\VB\Shop\TwitterZenba\outInstagram.txt", False, System.Text.Encoding.GetEncoding("UTF-8"))
+        Dim CgiInst As StreamWriter = New StreamWriter(F_kanriDrive() & "\VB\Shop\TwitterZenba\outInstagram.txt", False, System.Text.Encoding.GetEncoding("UTF-8"))
         CgiInst.WriteLine(strAll)
 
         CgiInst.WriteLine()
@@ -607,7 +607,7 @@ Module Module33
         FooBukidasi = Format(R_date, "yyMMdd") & R_zyo & Format(R_no, "00")
 
         ' The folder is emptied but not created here; it must already exist for the saves below.
-        DeleteFolder("C:\VB\NewHP\Twitter")
+        DeleteFolder(F_kanriDrive() & "\VB\NewHP\Twitter")
 
         '----------------------------------------------------------
 
@@ -634,12 +634,12 @@ Module Module33
         For J = 1 To 3
             drawGraph(UnoRank(J))
 
-            outForm01MainToJpeg("C:\VB\NewHP\Twitter\guraph" & J)
+            outForm01MainToJpeg(F_kanriDrive() & "\VB\NewHP\Twitter\guraph" & J)
         Next J
 
 
         frm00Main.tab01.SelectedIndex = 2
-        outForm01MainToJpeg("C:\VB\NewHP\Twitter\sisuu")
+        outForm01MainToJpeg(F_kanriDrive() & "\VB\NewHP\Twitter\sisuu")
 
 
         Dim Guma As String
@@ -662,7 +662,7 @@ Module Module33
 
         '-------------------------------------------------------
 
-        Using srTW As New StreamReader("C:\VB\NewHP\JraTwitterMoto.txt", System.Text.Encoding.Default)       'ランク馬が読み込む
+        Using srTW As New StreamReader(F_kanriDrive() & "\VB\NewHP\JraTwitterMoto.txt", System.Text.Encoding.Default)       'ランク馬が読み込む
             Do Until srTW.EndOfStream = True
                 FooMjyo = srTW.ReadLine()
                 strAll = strAll & vbNewLine & FooMjyo
@@ -696,7 +696,7 @@ Module Module33
         strAll = Replace(strAll, "raceName", R_name, 1, -1)       'keibazyo
         strAll = Replace(strAll, "Ｊ", "", 1, -1)       'Jyu
 
-        Dim CgiTwitter As StreamWriter = New StreamWriter("C:\VB\NewHP\Twitter\out.txt", False, System.Text.Encoding.GetEncoding("UTF-8"))
+        Dim CgiTwitter As StreamWriter = New StreamWriter(F_kanriDrive() & "\VB\NewHP\Twitter\out.txt", False, System.Text.Encoding.GetEncoding("UTF-8"))
         CgiTwitter.WriteLine(strAll)
 
         CgiTwitter.WriteLine()
@@ -704,7 +704,7 @@ Module Module33
         '---------------------------------------------------------------------------------
 
         strAll = ""
-        Using srTW2 As New StreamReader("C:\VB\NewHP\JraInstagramMoto.txt", System.Text.Encoding.Default)       'ランク馬が読み込む
+        Using srTW2 As New StreamReader(F_kanriDrive() & "\VB\NewHP\JraInstagramMoto.txt", System.Text.Encoding.Default)       'ランク馬が読み込む
             Do Until srTW2.EndOfStream = True
                 FooMjyo = srTW2.ReadLine()
                 strAll = strAll & vbNewLine & FooMjyo
@@ -738,7 +738,7 @@ Module Module33
         strAll = Replace(strAll, "raceName", R_name, 1, -1)       'keibazyo
         strAll = Replace(strAll, "Ｊ", "", 1, -1)       'Jyu
 
-        Dim CgiInst As StreamWriter = New StreamWriter("C:\VB\NewHP\Twitter\outInstagram.txt", False, System.Text.Encoding.GetEncoding("UTF-8"))
+        Dim CgiInst As StreamWriter = New StreamWriter(F_kanriDrive() & "\VB\NewHP\Twitter\outInstagram.txt", False, System.Text.Encoding.GetEncoding("UTF-8"))
         CgiInst.WriteLine(strAll)
 
         CgiInst.WriteLine()

@@ -20,10 +20,10 @@ Module Module35
 
         Dim webTemp As String
 
-        ' Only the drive letter of F_myPath is kept. Output goes to a yyMMdd folder per race date,
+        ' The drive is F_kanriDrive(). Output goes to a yyMMdd folder per race date,
         ' which must already exist because StreamWriter does not create folders.
-        Dim writeFileName As String = Mid(F_myPath, 1, 1) & ":\VB\jraSpAnalyzerGOLD\認証\" & Format(R_date, "yyMMdd") & "\SP\"
-        Dim readFileName As String = Mid(F_myPath, 1, 1) & ":\VB\jraSpAnalyzerGOLD\認証\WebMoto\"
+        Dim writeFileName As String = F_kanriDrive() & "\VB\jraSpAnalyzerGOLD\認証\" & Format(R_date, "yyMMdd") & "\SP\"
+        Dim readFileName As String = F_kanriDrive() & "\VB\jraSpAnalyzerGOLD\認証\WebMoto\"
 
         Dim webAll As String
 

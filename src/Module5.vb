@@ -168,6 +168,14 @@ err_:
     End Function
 
     ''' <summary>
+    ''' 管理者用ドライブ（管理用の C:\VB\... や 実行ファイルのドライブ:\VB\... の "C:"）。Jra.ini の
+    ''' KanriDrive がフォルダを指せばそのフォルダ、無ければ実行ファイルのドライブ。末尾に \ は付かない。
+    ''' </summary>
+    Public Function F_kanriDrive() As String
+        F_kanriDrive = New cIni(F_appPath() & "\Jra.ini").GetIniString("SpAnalyzer", "KanriDrive", Mid(F_myPath(), 1, 1) & ":")
+    End Function
+
+    ''' <summary>
     ''' Expects the two-digit codes "01" to "10" that F_convertZyoJRA produces; any other input
     ''' leaves the result Nothing.
     ''' </summary>

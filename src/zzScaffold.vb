@@ -51,16 +51,3 @@ Module zzScaffoldGrids
     End Sub
 End Module
 '=== END grids ===
-
-'=== BLOCK frm02Kanri (issue 10) ===
-Public Class frm02Kanri
-    Inherits System.Windows.Forms.Form
-    Friend TextBox1 As New TextBox
-    Friend TextBox3 As New TextBox
-    Friend TextBox4 As New TextBox
-    Friend cmbTarNen As New ComboBox
-    Friend cmbInstaHyodai As New ComboBox
-    Friend txtInstHyoudai As New TextBox
-    Friend StatusLabel1 As New ToolStripStatusLabel
-End Class
-'=== END frm02Kanri ===
