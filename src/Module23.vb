@@ -101,7 +101,7 @@ Module Module23
 
                 ' The source name is venue, two-digit race and two-digit horse, so race 11 horse 3
                 ' reads venue & "1103.bmp".
-                g.DrawImage(Image.FromFile(strJarFolder & strKaiZyo(i) & Format(intRno(i), "00") & Format(i2, "00") & ".bmp"), xC, yC, widthPic, heightPic)
+                g.DrawImage(Image.FromFile(Replace(strJarFolder & strKaiZyo(i) & Format(intRno(i), "00") & Format(i2, "00") & ".bmp", "\", "/")), xC, yC, widthPic, heightPic)
             Next
         Else
             '配置する写真のサイズを決める
@@ -128,7 +128,7 @@ Module Module23
                         yC = heightPic * 3 + heightTitle
                 End Select
 
-                g.DrawImage(Image.FromFile(strJarFolder & strKaiZyo(i) & Format(intRno(i), "00") & Format(i2, "00") & ".bmp"), xC, yC, widthPic, heightPic)
+                g.DrawImage(Image.FromFile(Replace(strJarFolder & strKaiZyo(i) & Format(intRno(i), "00") & Format(i2, "00") & ".bmp", "\", "/")), xC, yC, widthPic, heightPic)
             Next
         End If
         ''Bitmapをピクチャボックスに表示する
@@ -142,7 +142,7 @@ Module Module23
         With frm00Main.PictureGraphAll
             If (.Image Is Nothing) = False Then
                 '書き出し
-                .Image.Save(jpegFileName, System.Drawing.Imaging.ImageFormat.Jpeg)
+                .Image.Save(Replace(jpegFileName, "\", "/"), System.Drawing.Imaging.ImageFormat.Jpeg)
 
                 '後片付け
                 '開放

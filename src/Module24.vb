@@ -4,8 +4,9 @@ Imports iTextSharp.text.pdf
 
 Module Module24
 
-    Private strJarFolder As String = F_kanriDrive() & "\VB\JraSpAnalyzerGOLD\認証\PDF\出力\"            'JRA-VAN用pdf
-    Private strPdfFolder As String = F_kanriDrive() & "\VB\JraSpAnalyzerGOLD\認証\PDF\"
+    ' modPdfJra (Module23) の 00.csv と Out\ の JPEG を読む：Module23 と同じフォルダ
+    Private strJarFolder As String = F_kanriDrive() & "\VB\jraSpGraphDataLab\Picture\"            'JRA-VAN用pdf
+    Private strPdfFolder As String = F_kanriDrive() & "\VB\NarTipsterGOLD\PDF_JRA\"
     Private strKaiZyo(50) As String
     Private intRno(50) As Integer
     Private intRtousuu(50) As Integer
@@ -120,6 +121,7 @@ Module Module24
 
         '最終処理
         doc.Close()
+        fs.Close()  ' iTextSharp.LGPLv2.Core の doc.Close はファイルを閉じない
     End Sub
 
     ''' <summary>

@@ -28,6 +28,7 @@ Module Module33
 
         IO.Directory.CreateDirectory(F_kanriDrive() & "\VB\JraSpAnalyzerGOLD\認証\PDF")
         IO.Directory.CreateDirectory(F_kanriDrive() & "\VB\JraSpAnalyzerGOLD\認証\PDF\出力")
+        IO.Directory.CreateDirectory(F_kanriDrive() & "\VB\JraSpAnalyzerGOLD\認証\" & Format(R_date, "yyMMdd"))    'pdfZyoCreat の出力先
 
         ' Dir returns the first matching file name or an empty string, so the folder is emptied
         ' only when it holds a file; files of an earlier race, such as a second graph page, then
@@ -93,6 +94,8 @@ Module Module33
         ' The PDF published on the site is the dated "-LastR.pdf" file, copied under the name
         ' FooBukidasi.pdf so it matches the link written below.
         tarFile = F_kanriDrive() & "\VB\JraSpAnalyzerGOLD\認証\" & Format(R_date, "yyMMdd") & "\" & FooFolderName & Format(R_date, "yyMMdd") & "-LastR.pdf"
+        ' 1R は pdfZyoCreat が "-LastR" の付かない名前で書く
+        If R_no = 1 Then tarFile = Replace(tarFile, "-LastR", "")
         strFile = F_kanriDrive() & "\VB\NewHP\freejra\" & outFileName
 
         My.Computer.FileSystem.CopyFile( _
@@ -759,13 +762,28 @@ Module Module33
 
         'Form1のDrawToBitmapメソッドを呼び出す
         frm00Main.DrawToBitmap(btApp, New Rectangle(0, 0, frm00Main.Width, frm00Main.Height))
+        drawChildrenToBitmap(btApp, frm00Main, 0, 0)
 
         'Jpegで保存する
-        btApp.Save(strFileName & ".jpg", System.Drawing.Imaging.ImageFormat.Jpeg)
+        btApp.Save(Replace(strFileName & ".jpg", "\", "/"), System.Drawing.Imaging.ImageFormat.Jpeg)
 
         'btAppの破棄
         btApp.Dispose()
 
+    End Sub
+
+    ''' <summary>
+    ''' Mono の DrawToBitmap はそのコントロールしか描かない（Windows は子コントロールも描く）ので、
+    ''' 見えている子コントロールを奥から順に、親の中の位置に重ねて描く。
+    ''' </summary>
+    Private Sub drawChildrenToBitmap(ByVal bmp As System.Drawing.Bitmap, ByVal parent As Control, ByVal x As Integer, ByVal y As Integer)
+        For i As Integer = parent.Controls.Count - 1 To 0 Step -1
+            Dim c As Control = parent.Controls(i)
+            If c.Visible Then
+                c.DrawToBitmap(bmp, New Rectangle(x + c.Left, y + c.Top, c.Width, c.Height))
+                drawChildrenToBitmap(bmp, c, x + c.Left, y + c.Top)
+            End If
+        Next
     End Sub
 
     ''' <summary>
