@@ -1,0 +1,146 @@
+Imports System.Collections.Generic
+Imports System.Linq
+Imports System.Reflection
+Imports System.Text
+
+''' <summary>
+''' JRA-VAN mode: the DataLab load (JV-Link stand-in serving tests/JvData) into JraVanDB.mdb, reading
+''' 1R of the sample day from it, and the database initialisation. Behind the expiry check.
+''' </summary>
+Public Class JvTests
+
+    Private Shared Function Sample(ByVal name As String) As String
+        Dim d As String = AppDomain.CurrentDomain.BaseDirectory
+        Do Until File.Exists(Path.Combine(d, "Tests.vbproj"))
+            d = Path.GetDirectoryName(d.TrimEnd(Path.DirectorySeparatorChar))
+        Loop
+        Return Path.Combine(d, name)
+    End Function
+
+    ' A fresh app folder in JRA-VAN mode, set up as frm00Main_Load sets it up.
+    Private Shared Sub StartVan()
+        TestApp.Fresh()
+        File.WriteAllText(Module5.F_appPath() & "\Jra.ini", "[SpAnalyzer]" & vbCrLf & "Site=VAN" & vbCrLf)
+        ' Module2 builds this once per process; the program has one app folder, the tests one per test.
+        Module2.strConnectString = "Provider=Microsoft.Jet.OLEDB.4.0; Data Source=" & Module5.F_appPath() & "\JraVanDB.mdb;Persist Security Info=True;Jet OLEDB:Database Password="
+        Environment.SetEnvironmentVariable("JVLINK_DATA_DIR", Sample("JvData"))
+        Module6.modVanHantei()
+        Module6.subSetConst()
+        Module6.subSetKigen()
+    End Sub
+
+    Private Shared Function Open(ByVal db As String) As ADODB.Connection
+        Open = New ADODB.Connection
+        Open.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & Module5.F_appPath() & "\" & db)
+    End Function
+
+    Private Shared Function Count(ByVal db As String, ByVal sql As String) As Integer
+        Dim cn As ADODB.Connection = Open(db)
+        Dim rs As New ADODB.Recordset
+        rs.Open(sql, cn, ADODB.CursorTypeEnum.adOpenKeyset, ADODB.LockTypeEnum.adLockOptimistic)
+        Count = rs.RecordCount
+        rs.Close()
+        cn.Close()
+    End Function
+
+    ' Answers the message boxes that a job shows on this thread and keeps their texts.
+    Private Class Boxes
+        Implements IDisposable
+        Public ReadOnly Texts As New List(Of String)
+        Public Answer As DialogResult = DialogResult.OK
+        Private WithEvents mTimer As New Timer With {.Interval = 100}
+
+        Public Sub New()
+            mTimer.Start()
+        End Sub
+
+        Private Sub Tick(ByVal sender As Object, ByVal e As EventArgs) Handles mTimer.Tick
+            For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
+                If f.GetType().Name = "MessageBoxForm" AndAlso f.Visible Then
+                    Texts.Add(CStr(f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f)))
+                    f.DialogResult = Answer
+                End If
+            Next
+        End Sub
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            mTimer.Dispose()
+        End Sub
+    End Class
+
+    <Fact>
+    Public Sub DataLabLoadImportsTheFilesAndASecondLoadIsNewest()
+        StartVan()
+        Using box As New Boxes
+            Module25.modLoadDataLab()
+            Assert.Equal({"読込を完了しました"}, box.Texts)
+            Assert.Equal(3, Count("JraVanDB.mdb", "SELECT * FROM RACE"))
+            Assert.Equal(24, Count("JraVanDB.mdb", "SELECT * FROM UMA_RACE"))
+            Assert.Equal(4, Count("JraVanDB.mdb", "SELECT * FROM SCHEDULE"))
+            Assert.Equal(1, Count("kaisai.mdb", "SELECT * FROM kaisai WHERE Year02 = '2026' AND MonthDay = '1212' AND JyoCD = '06'"))
+
+            box.Texts.Clear()
+            Module25.modLoadDataLab()
+            Assert.Equal({"データは最新です。-1", "読込を完了しました"}, box.Texts)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ReadingRace1FillsRunnersHistoriesAndIndexes()
+        StartVan()
+        Using box As New Boxes
+            Module25.modLoadDataLab()
+        End Using
+        Dim cn As ADODB.Connection = Open("narbase.dat")
+        For Each sql As String In File.ReadAllLines(Sample("JvNarbase.sql"))
+            If sql.StartsWith("INSERT") Then cn.Execute(sql)
+        Next
+        cn.Close()
+
+        Assert.True(Module26.funRaceReadJRA("中山", #12/12/2026#, 1))
+        Assert.Equal(8, R_tousuu)
+        Assert.Equal("ミナトノヒカリ", U_name(1))
+        Assert.Equal("", U_zyo(8, 1))                   ' first start: no past run
+        ' runner 2 ran twice, newest first, with the race's distance and the runner's time
+        Assert.Equal(#11/29/2026#, U_date(2, 1))
+        Assert.Equal(#11/22/2026#, U_date(2, 2))
+        Assert.Equal(1400, U_kyori(2, 1))
+        Assert.Equal(126.0!, U_time(2, 1))
+        ' runner 3 won 2026/11/22 東京 ダ1600 in 1:39.2 (mean 99.5, variant -0.4, 55kg)
+        Assert.Equal(1, U_cyaku(3, 1))
+        Assert.Equal(68.81!, U_sisuu(3, 1), 2)
+    End Sub
+
+    <Fact>
+    Public Sub ALaterRecordUpdatesTheRaceAndAnOlderOneDoesNot()
+        StartVan()
+        Dim card As String = File.ReadAllLines(Sample("JvData/RACE20261212.jvd"), Encoding.GetEncoding(932))(0) & vbCrLf
+        Dim result As String = "RA7" & "20261214" & Mid(card, 12)   ' the same race's results, made later
+        Dim import As New ZclsDBImport
+        import.SetData(card, 110000)
+        import.SetData(result, 110000)
+        import.SetData(card, 110000)
+        Assert.Equal(1, Count("JraVanDB.mdb", "SELECT * FROM RACE"))
+        Assert.Equal(1, Count("JraVanDB.mdb", "SELECT * FROM RACE WHERE DataKubun = '7' AND MakeDate = '20261214'"))
+    End Sub
+
+    <Fact>
+    Public Sub DatabaseInitialisationEmptiesTheImportAndResetsTheStamp()
+        StartVan()
+        Using box As New Boxes
+            Module25.modLoadDataLab()
+            box.Answer = DialogResult.Yes
+            WindowsApplication1.My.MyProject.Forms.frm00Main.データベースの初期化ToolStripMenuItem.PerformClick()
+            Assert.Equal("初期化完了", box.Texts.Last)
+            For Each table As String In {"RACE", "UMA_RACE", "SCHEDULE"}
+                Assert.Equal(0, Count("JraVanDB.mdb", "SELECT * FROM " & table))
+            Next
+            Assert.Equal(0, Count("kaisai.mdb", "SELECT * FROM kaisai"))
+
+            ' the stamp is reset, so the next load reads every file again
+            box.Answer = DialogResult.OK
+            Module25.modLoadDataLab()
+            Assert.Equal(3, Count("JraVanDB.mdb", "SELECT * FROM RACE"))
+        End Using
+    End Sub
+End Class
