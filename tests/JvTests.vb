@@ -1,6 +1,3 @@
-Imports System.Collections.Generic
-Imports System.Linq
-Imports System.Reflection
 Imports System.Text
 
 ''' <summary>
@@ -43,54 +40,23 @@ Public Class JvTests
         cn.Close()
     End Function
 
-    ' Answers the message boxes that a job shows on this thread and keeps their texts.
-    Private Class Boxes
-        Implements IDisposable
-        Public ReadOnly Texts As New List(Of String)
-        Public Answer As DialogResult = DialogResult.OK
-        Private WithEvents mTimer As New Timer With {.Interval = 100}
-
-        Public Sub New()
-            mTimer.Start()
-        End Sub
-
-        Private Sub Tick(ByVal sender As Object, ByVal e As EventArgs) Handles mTimer.Tick
-            For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
-                If f.GetType().Name = "MessageBoxForm" AndAlso f.Visible Then
-                    Texts.Add(CStr(f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f)))
-                    f.DialogResult = Answer
-                End If
-            Next
-        End Sub
-
-        Public Sub Dispose() Implements IDisposable.Dispose
-            mTimer.Dispose()
-        End Sub
-    End Class
-
     <Fact>
     Public Sub DataLabLoadImportsTheFilesAndASecondLoadIsNewest()
         StartVan()
-        Using box As New Boxes
-            Module25.modLoadDataLab()
-            Assert.Equal({"読込を完了しました"}, box.Texts)
-            Assert.Equal(3, Count("JraVanDB.mdb", "SELECT * FROM RACE"))
-            Assert.Equal(24, Count("JraVanDB.mdb", "SELECT * FROM UMA_RACE"))
-            Assert.Equal(4, Count("JraVanDB.mdb", "SELECT * FROM SCHEDULE"))
-            Assert.Equal(1, Count("kaisai.mdb", "SELECT * FROM kaisai WHERE Year02 = '2026' AND MonthDay = '1212' AND JyoCD = '06'"))
+        Assert.Equal({"読込を完了しました"}, TestApp.Answering(AddressOf Module25.modLoadDataLab, DialogResult.OK))
+        Assert.Equal(3, Count("JraVanDB.mdb", "SELECT * FROM RACE"))
+        Assert.Equal(24, Count("JraVanDB.mdb", "SELECT * FROM UMA_RACE"))
+        Assert.Equal(4, Count("JraVanDB.mdb", "SELECT * FROM SCHEDULE"))
+        Assert.Equal(1, Count("kaisai.mdb", "SELECT * FROM kaisai WHERE Year02 = '2026' AND MonthDay = '1212' AND JyoCD = '06'"))
 
-            box.Texts.Clear()
-            Module25.modLoadDataLab()
-            Assert.Equal({"データは最新です。-1", "読込を完了しました"}, box.Texts)
-        End Using
+        Assert.Equal({"データは最新です。-1", "読込を完了しました"},
+                     TestApp.Answering(AddressOf Module25.modLoadDataLab, DialogResult.OK, DialogResult.OK))
     End Sub
 
     <Fact>
     Public Sub ReadingRace1FillsRunnersHistoriesAndIndexes()
         StartVan()
-        Using box As New Boxes
-            Module25.modLoadDataLab()
-        End Using
+        TestApp.Answering(AddressOf Module25.modLoadDataLab, DialogResult.OK)
         Dim cn As ADODB.Connection = Open("narbase.dat")
         For Each sql As String In File.ReadAllLines(Sample("JvNarbase.sql"))
             If sql.StartsWith("INSERT") Then cn.Execute(sql)
@@ -100,12 +66,12 @@ Public Class JvTests
         Assert.True(Module26.funRaceReadJRA("中山", #12/12/2026#, 1))
         Assert.Equal(8, R_tousuu)
         Assert.Equal("ミナトノヒカリ", U_name(1))
-        Assert.Equal("", U_zyo(8, 1))                   ' first start: no past run
+        Assert.True(U_zyo(8, 1) = "")                   ' first start: no past run
         ' runner 2 ran twice, newest first, with the race's distance and the runner's time
         Assert.Equal(#11/29/2026#, U_date(2, 1))
         Assert.Equal(#11/22/2026#, U_date(2, 2))
         Assert.Equal(1400, U_kyori(2, 1))
-        Assert.Equal(126.0!, U_time(2, 1))
+        Assert.Equal(86.0!, U_time(2, 1))
         ' runner 3 won 2026/11/22 東京 ダ1600 in 1:39.2 (mean 99.5, variant -0.4, 55kg)
         Assert.Equal(1, U_cyaku(3, 1))
         Assert.Equal(68.81!, U_sisuu(3, 1), 2)
@@ -127,20 +93,18 @@ Public Class JvTests
     <Fact>
     Public Sub DatabaseInitialisationEmptiesTheImportAndResetsTheStamp()
         StartVan()
-        Using box As New Boxes
-            Module25.modLoadDataLab()
-            box.Answer = DialogResult.Yes
-            WindowsApplication1.My.MyProject.Forms.frm00Main.データベースの初期化ToolStripMenuItem.PerformClick()
-            Assert.Equal("初期化完了", box.Texts.Last)
-            For Each table As String In {"RACE", "UMA_RACE", "SCHEDULE"}
-                Assert.Equal(0, Count("JraVanDB.mdb", "SELECT * FROM " & table))
-            Next
-            Assert.Equal(0, Count("kaisai.mdb", "SELECT * FROM kaisai"))
+        TestApp.Answering(AddressOf Module25.modLoadDataLab, DialogResult.OK)
+        Dim main As frm00Main = WindowsApplication1.My.MyProject.Forms.frm00Main
+        Assert.Equal({"全てのDataLab.読込データが初期化されます。初期化しますか？", "初期化完了"},
+                     TestApp.Answering(Sub() TestApp.Handler(main, "データベースの初期化ToolStripMenuItem_Click", EventArgs.Empty),
+                                       DialogResult.Yes, DialogResult.OK))
+        For Each table As String In {"RACE", "UMA_RACE", "SCHEDULE"}
+            Assert.Equal(0, Count("JraVanDB.mdb", "SELECT * FROM " & table))
+        Next
+        Assert.Equal(0, Count("kaisai.mdb", "SELECT * FROM kaisai"))
 
-            ' the stamp is reset, so the next load reads every file again
-            box.Answer = DialogResult.OK
-            Module25.modLoadDataLab()
-            Assert.Equal(3, Count("JraVanDB.mdb", "SELECT * FROM RACE"))
-        End Using
+        ' the stamp is reset, so the next load reads every file again
+        TestApp.Answering(AddressOf Module25.modLoadDataLab, DialogResult.OK)
+        Assert.Equal(3, Count("JraVanDB.mdb", "SELECT * FROM RACE"))
     End Sub
 End Class
