@@ -34,6 +34,11 @@ Namespace AxJVDTLabLib
         ' The ActiveX state the Designer restores from the form's resources; nothing here uses it.
         Public Property OcxState As AxHost.State
 
+        ' JV-Link shows nothing on its form at run time.
+        Public Sub New()
+            Visible = False
+        End Sub
+
         Public Sub BeginInit() Implements System.ComponentModel.ISupportInitialize.BeginInit
         End Sub
 
