@@ -109,6 +109,47 @@ Module Module6
         objConnect.Dispose()
     End Sub
 
+    'GOLD情報ファイルの更新：ダウンロードしたファイルを選んで narbase.dat と置き換える
+    Public Sub subBabaFile()
+        Dim sOpenFileDialog As OpenFileDialog = New OpenFileDialog
+        sOpenFileDialog.Title = "GOLD情報ファイルの選択"
+        sOpenFileDialog.Filter = "GOLD情報ファイル(*.nar)|*.nar"
+        If sOpenFileDialog.ShowDialog() <> DialogResult.OK Then Exit Sub
+
+        Call subBabaFileKoushin(sOpenFileDialog.FileName)
+    End Sub
+
+    Public Sub subBabaFileKoushin(ByVal strFile As String)
+        'Gold情報ファイルか？（version と T_kaisai が読めること）
+        Dim datNew As Date
+        Try
+            Dim objConnect As New OleDb.OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0; Data Source=" & strFile & ";Persist Security Info=True;Jet OLEDB:Database Password=DB_PASSWORD_PLACEHOLDER")
+            Dim dsBaba As New DataSet("dsBaba")
+            Try
+                Dim adpAdapter As New OleDb.OleDbDataAdapter("SELECT * FROM version", objConnect)
+                adpAdapter.Fill(dsBaba, "version")
+                adpAdapter = New OleDb.OleDbDataAdapter("SELECT * FROM T_kaisai", objConnect)
+                adpAdapter.Fill(dsBaba, "T_kaisai")
+            Finally
+                objConnect.Close()
+                objConnect.Dispose()
+            End Try
+            datNew = dsBaba.Tables("version").Rows(0)("newDate")
+        Catch ex As Exception
+            MsgBox("選択したファイルはGOLD情報ファイルではありません。更新しませんでした。")
+            Exit Sub
+        End Try
+
+        System.IO.File.Copy(strFile, F_appPath() & "\narbase.dat", True)
+
+        '有効期限、レース番号、開催の再設定
+        Call subSetKigen()
+        frm00Main.cmbTarRaceNo.Items.Clear()
+        Call setCmb()
+
+        MsgBox("GOLD情報ファイルを更新しました。バージョン " & Format(datNew, "yyyy/MM/dd") & "版")
+    End Sub
+
     'ver1.3.5追加
     Public Sub subKanri()
         If System.IO.File.Exists(F_myPath() & "\00kanri.id") = True Then

@@ -16,14 +16,6 @@ Public Class ZclsDBImport
 End Class
 '=== END ZclsDBImport ===
 
-'=== BLOCK subBabaFile (issue 9) ===
-Module zzScaffoldBaba
-    Public Sub subBabaFile()
-        Throw New NotImplementedException()
-    End Sub
-End Module
-'=== END subBabaFile ===
-
 '=== BLOCK grids (issue 5) ===
 Module zzScaffoldGrids
     Public Sub writeGraphGrid()

@@ -2,26 +2,9 @@
 ''' Mode switch (Jra.ini Site) through the program's own menu handlers, and the JRA-VAN start-up's code table.
 ''' </summary>
 Public Class IniTests
-    ' Clicks the menu item while a timer answers each message box that opens, in order.
+    ' Clicks the menu item while the message boxes that open are answered, in order.
     Friend Shared Sub ClickAnswering(ByVal item As ToolStripItem, ByVal ParamArray answers() As DialogResult)
-        Dim queue As New Queue(Of DialogResult)(answers)
-        Dim t As New Timer With {.Interval = 100}
-        AddHandler t.Tick, Sub()
-                               For Each f As Form In Application.OpenForms
-                                   If f.Modal AndAlso queue.Count > 0 Then
-                                       f.DialogResult = queue.Dequeue()
-                                       Exit For
-                                   End If
-                               Next
-                           End Sub
-        t.Start()
-        Try
-            item.PerformClick()
-        Finally
-            t.Stop()
-            t.Dispose()
-        End Try
-        Assert.Equal(0, queue.Count)
+        DialogAnswer.Run(AddressOf item.PerformClick, answers)
     End Sub
 
     <Fact>
@@ -61,3 +44,27 @@ Public Class IniTests
         Assert.False(File.Exists(Module5.F_appPath() & "\Jra.ini"))
     End Sub
 End Class
+
+''' <summary>Runs a step of the program while a timer answers each modal dialog (message box) that opens, in order.</summary>
+Friend Module DialogAnswer
+    Public Sub Run(ByVal action As Action, ByVal ParamArray answers() As DialogResult)
+        Dim queue As New Queue(Of DialogResult)(answers)
+        Dim t As New Timer With {.Interval = 100}
+        AddHandler t.Tick, Sub()
+                               For Each f As Form In Application.OpenForms
+                                   If f.Modal AndAlso queue.Count > 0 Then
+                                       f.DialogResult = queue.Dequeue()
+                                       Exit For
+                                   End If
+                               Next
+                           End Sub
+        t.Start()
+        Try
+            action()
+        Finally
+            t.Stop()
+            t.Dispose()
+        End Try
+        Assert.Equal(0, queue.Count)
+    End Sub
+End Module
