@@ -16,24 +16,3 @@ Public Class ZclsDBImport
 End Class
 '=== END ZclsDBImport ===
 
-'=== BLOCK grids (issue 5) ===
-Module zzScaffoldGrids
-    Public Sub writeGraphGrid()
-    End Sub
-    Public Sub iniBunseki()
-    End Sub
-End Module
-'=== END grids ===
-
-'=== BLOCK frm02Kanri (issue 10) ===
-Public Class frm02Kanri
-    Inherits System.Windows.Forms.Form
-    Friend TextBox1 As New TextBox
-    Friend TextBox3 As New TextBox
-    Friend TextBox4 As New TextBox
-    Friend cmbTarNen As New ComboBox
-    Friend cmbInstaHyodai As New ComboBox
-    Friend txtInstHyoudai As New TextBox
-    Friend StatusLabel1 As New ToolStripStatusLabel
-End Class
-'=== END frm02Kanri ===
