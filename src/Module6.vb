@@ -115,11 +115,8 @@ Module Module6
         sOpenFileDialog.Title = "GOLD情報ファイルの選択"
         sOpenFileDialog.Filter = "GOLD情報ファイル(*.nar)|*.nar"
         If sOpenFileDialog.ShowDialog() <> DialogResult.OK Then Exit Sub
+        Dim strFile As String = sOpenFileDialog.FileName
 
-        Call subBabaFileKoushin(sOpenFileDialog.FileName)
-    End Sub
-
-    Public Sub subBabaFileKoushin(ByVal strFile As String)
         'Gold情報ファイルか？（version と T_kaisai が読めること）
         Dim datNew As Date
         Try
