@@ -1,8 +1,8 @@
 Imports System.Drawing
 
 ''' <summary>
-''' The race display after a read: the program's own post-read routines (drawPrintBacyu, writeGraphGrid,
-''' drawGraph, iniBunseki, drawTaisen, in funRaceRead's order) on a small race put into the globals the
+''' The race display after a read: the program's own post-read routines (funCalSpSisuu, drawPrintBacyu,
+''' writeGraphGrid, drawGraph, iniBunseki, drawTaisen, in funRaceRead's order) on a small race put into the globals the
 ''' way the readers fill them, and the main form's handlers on the grids.
 ''' </summary>
 Public Class GridTests
@@ -18,11 +18,9 @@ Public Class GridTests
         R_kyori = 1600
         R_siba = 1
         Dim names() As String = {"", "アルファ", "ベータ", "ガンマ"}
-        Dim marks() As String = {"", "◎", "○", "▲"}
         For i As Integer = 1 To 3
             U_waku(i, 0) = i
             U_name(i) = names(i)
-            sirusi(i) = marks(i)
         Next
         Run(1, 1, #4/28/2024#, "Ｊ東京", 0, 1, 94.0F, 80)
         Run(1, 2, #10/1/2023#, "Ｊ中山", 0, 3, 121.0F, 70)
@@ -33,7 +31,9 @@ Public Class GridTests
 
         ' Errors raise instead of showing a message box.
         booKanri = True
+        TestApp.Fresh()
         Dim f As frm00Main = WindowsApplication1.My.MyProject.Forms.frm00Main
+        funCalSpSisuu()
         drawPrintBacyu()
         writeGraphGrid()
         GraphShift = 0
@@ -63,8 +63,9 @@ Public Class GridTests
     <Fact>
     Public Sub EveryRunnerIsListed()
         Dim f As frm00Main = ShowRace()
-        ' 馬柱: row k-1; graph list: row k; 対戦表: row k-1 and a column for the race runners 1 and 2 ran.
+        ' 馬柱: row k-1; graph list and 指数検証: row k; 対戦表: row k-1 and a column for the race runners 1 and 2 ran.
         Assert.Equal("ガンマ" & vbCrLf, f.gridPrintBacyu(3, 2).Value)
+        Assert.Equal("ガンマ", f.gridKensyou(2, 3).Value)
         Assert.Equal("ガンマ", f.DataGridView1(3, 3).Value)
         Assert.Equal("ガンマ", f.gridTaisen(3, 2).Value)
         Assert.Equal("1着 80", f.gridTaisen(7, 0).Value)
