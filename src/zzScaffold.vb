@@ -16,24 +16,3 @@ Public Class ZclsDBImport
 End Class
 '=== END ZclsDBImport ===
 
-'=== BLOCK subBabaFile (issue 9) ===
-Module zzScaffoldBaba
-    Public Sub subBabaFile()
-        Throw New NotImplementedException()
-    End Sub
-End Module
-'=== END subBabaFile ===
-
-
-'=== BLOCK frm02Kanri (issue 10) ===
-Public Class frm02Kanri
-    Inherits System.Windows.Forms.Form
-    Friend TextBox1 As New TextBox
-    Friend TextBox3 As New TextBox
-    Friend TextBox4 As New TextBox
-    Friend cmbTarNen As New ComboBox
-    Friend cmbInstaHyodai As New ComboBox
-    Friend txtInstHyoudai As New TextBox
-    Friend StatusLabel1 As New ToolStripStatusLabel
-End Class
-'=== END frm02Kanri ===
