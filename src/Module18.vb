@@ -230,6 +230,8 @@ Module Module18
                 tarShop = strTarget & "\pdfJra\" & FileCp & Format(tarDate, "MMdd") & ".pdf"
                 My.Computer.FileSystem.CopyFile(strPdfFile, tarShop, Microsoft.VisualBasic.FileIO.UIOption.OnlyErrorDialogs, Microsoft.VisualBasic.FileIO.UICancelOption.DoNothing)
                 strPdfFile = tarDirectori & "\" & Format(tarDate, "yyMMdd") & "\" & FileCp & Format(tarDate, "yyMMdd") & "-LastR.pdf"
+                ' 1R だけ読めたとき（Ryy = 1）は pdfZyoCreat が二度とも "-LastR" の付かない名前で書く
+                If Ryy = 1 Then strPdfFile = Replace(strPdfFile, "-LastR", "")
                 tarShop = strTarget & "\pdfJra\" & FileCp & Format(tarDate, "MMdd") & "-LastR.pdf"
                 My.Computer.FileSystem.CopyFile(strPdfFile, tarShop, Microsoft.VisualBasic.FileIO.UIOption.OnlyErrorDialogs, Microsoft.VisualBasic.FileIO.UICancelOption.DoNothing)
 

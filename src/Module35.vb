@@ -10,7 +10,7 @@ Module Module35
                 If .Image IsNot Nothing Then
                     ' This name must match the img src built in WebOutMoble. For example, race 5,
                     ' runner 3 gives graphJ, then the course code, then "0503.jpg".
-                    .Image.Save(writeFileName + "\graphJ" & F_convertZyoJRA(R_zyo) & Format(R_no, "00") & Format(j, "00") & ".jpg", System.Drawing.Imaging.ImageFormat.Jpeg)
+                    .Image.Save(Replace(writeFileName + "\graphJ" & F_convertZyoJRA(R_zyo) & Format(R_no, "00") & Format(j, "00") & ".jpg", "\", "/"), System.Drawing.Imaging.ImageFormat.Jpeg)
                 End If
             End With
         Next
@@ -22,8 +22,8 @@ Module Module35
 
         ' The drive is F_kanriDrive(). Output goes to a yyMMdd folder per race date,
         ' which must already exist because StreamWriter does not create folders.
-        Dim writeFileName As String = F_kanriDrive() & "\VB\jraSpAnalyzerGOLD\認証\" & Format(R_date, "yyMMdd") & "\SP\"
-        Dim readFileName As String = F_kanriDrive() & "\VB\jraSpAnalyzerGOLD\認証\WebMoto\"
+        Dim writeFileName As String = F_kanriDrive() & "\VB\JraSpAnalyzerGOLD\認証\" & Format(R_date, "yyMMdd") & "\SP\"
+        Dim readFileName As String = F_kanriDrive() & "\VB\JraSpAnalyzerGOLD\認証\WebMoto\"
 
         Dim webAll As String
 
