@@ -173,6 +173,7 @@ Module Module22
         Next RR
         '文書を閉じる
         doc.Close()  ' PDF文書をクローズする(重要)
+        stream.Close()  ' iTextSharp.LGPLv2.Core の doc.Close はファイルを閉じない
     End Sub
 
     ''' <summary>
@@ -185,7 +186,7 @@ Module Module22
         Dim temp As String = jpegFileName
         With frm00Main.Picture3
             If .Image IsNot Nothing Then
-                .Image.Save(temp, System.Drawing.Imaging.ImageFormat.Jpeg)
+                .Image.Save(Replace(temp, "\", "/"), System.Drawing.Imaging.ImageFormat.Jpeg)
             End If
             ' Disposing after the save frees the bitmap. Clearing the reference stops the
             ' PictureBox from painting a disposed image.
@@ -208,7 +209,7 @@ Module Module22
         Dim temp As String = jpegFileName
         With frm00Main.PictureGraphAll
             If .Image IsNot Nothing Then
-                .Image.Save(temp, System.Drawing.Imaging.ImageFormat.Jpeg)
+                .Image.Save(Replace(temp, "\", "/"), System.Drawing.Imaging.ImageFormat.Jpeg)
             End If
             If .Image IsNot Nothing Then
                 '表示されているイメージを破棄する

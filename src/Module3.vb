@@ -91,7 +91,7 @@ Module Module3
         With frm00Main.PictureGraphAll
             If (.Image Is Nothing) = False Then
                 '書き出し
-                .Image.Save(jpegFileName, System.Drawing.Imaging.ImageFormat.Jpeg)
+                .Image.Save(Replace(jpegFileName, "\", "/"), System.Drawing.Imaging.ImageFormat.Jpeg)
 
             End If
             ' Disposing .Image also releases bmp, since it is the same object. Setting Nothing
