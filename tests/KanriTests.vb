@@ -1,0 +1,121 @@
+Imports System.Collections.Generic
+Imports System.Linq
+
+''' <summary>
+''' The administrator menu (frm02Kanri) in JRA-VAN mode: the day and the period patrol over the sample JV-Data
+''' (tests/JvData, loaded through the DataLab load), on a fresh administrator's drive (F_kanriDrive: the shipped
+''' admin/ tree beside the exe, with the font link) and with 00kanri.id beside the exe. Behind the expiry check:
+''' only 1R of each venue is read, 2R..12R are refused as for any user.
+''' </summary>
+Public Class KanriTests
+    Implements IDisposable
+
+    Private ReadOnly drive As String = Path.Combine(Path.GetTempPath(), "tipster-kanri-" & Guid.NewGuid.ToString("N"))
+    Private ReadOnly refused As IEnumerable(Of String) = Enumerable.Repeat("Gold情報ファイルを更新してください。", 11)
+
+    Private Shared Function Sample(ByVal name As String) As String
+        Dim d As String = AppDomain.CurrentDomain.BaseDirectory
+        Do Until File.Exists(Path.Combine(d, "Tests.vbproj"))
+            d = Path.GetDirectoryName(d.TrimEnd(Path.DirectorySeparatorChar))
+        Loop
+        Return Path.Combine(d, name)
+    End Function
+
+    ' JRA-VAN mode as frm00Main_Load sets it up, the sample loaded and its meeting in narbase.dat; the
+    ' administrator's drive made as tools/kanri.sh makes it and named in Jra.ini; 00kanri.id beside the exe.
+    Public Sub New()
+        TestApp.Fresh()
+        File.WriteAllText(F_appPath() & "\Jra.ini", "[SpAnalyzer]" & vbCrLf & "Site=VAN" & vbCrLf & "KanriDrive=" & drive & vbCrLf)
+        Module2.strConnectString = "Provider=Microsoft.Jet.OLEDB.4.0; Data Source=" & F_appPath() & "\JraVanDB.mdb;Persist Security Info=True;Jet OLEDB:Database Password="
+        Environment.SetEnvironmentVariable("JVLINK_DATA_DIR", Sample("JvData"))
+        Module6.modVanHantei()
+        Module6.subSetConst()
+        Module6.subSetKigen()
+        TestApp.Answering(AddressOf Module25.modLoadDataLab, DialogResult.OK)
+        Dim cn As New ADODB.Connection
+        cn.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & F_appPath() & "\narbase.dat")
+        For Each sql As String In File.ReadAllLines(Sample("JvNarbase.sql"))
+            If sql.StartsWith("INSERT") Then cn.Execute(sql)
+        Next
+        cn.Close()
+
+        FileIO.FileSystem.CopyDirectory(Path.Combine(F_myPath(), "admin"), drive)
+        Directory.CreateDirectory(Path.Combine(drive, "windows/fonts"))
+        Process.Start("ln", "-s /usr/share/fonts/truetype/wqy/wqy-zenhei.ttc " & Path.Combine(drive, "windows/fonts/msgothic.ttc")).WaitForExit()
+        File.WriteAllText(Path.Combine(F_myPath(), "00kanri.id"), "")
+        Module6.subKanri()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        File.Delete(Path.Combine(F_myPath(), "00kanri.id"))
+        booKanri = False
+    End Sub
+
+    Private Shared Function Kanri() As frm02Kanri
+        Return WindowsApplication1.My.MyProject.Forms.frm02Kanri
+    End Function
+
+    Private Function RanaCodes() As List(Of String)
+        RanaCodes = New List(Of String)
+        Dim cn As New ADODB.Connection
+        cn.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & drive & "/VB/JraSpAnalyzerGOLD/DB/JraRana.mdb")
+        Dim rs As New ADODB.Recordset
+        rs.Open("SELECT * FROM T_Rana ORDER BY R_code", cn, ADODB.CursorTypeEnum.adOpenKeyset, ADODB.LockTypeEnum.adLockOptimistic)
+        Do Until rs.EOF
+            RanaCodes.Add(CStr(rs.Fields("R_code").Value) & " " & CStr(rs.Fields("R_ana1").Value))
+            rs.MoveNext()
+        Loop
+        rs.Close()
+        cn.Close()
+    End Function
+
+    <Fact>
+    Public Sub DayPatrolWritesPagesPicturesPdfsAndTheLogOfTheRaceItCanRead()
+        Dim day As String = drive & "/VB/JraSpAnalyzerGOLD/認証/261212/"
+        Kanri().Show()
+        Kanri().TextBox1.Text = "2026/12/12"
+        Assert.Equal(refused.Concat({"巡回を完了"}),
+                     TestApp.Answering(AddressOf Kanri().Button1.PerformClick, Enumerable.Repeat(CObj(DialogResult.OK), 12).ToArray()))
+        Assert.Equal("巡回を完了", WindowsApplication1.My.MyProject.Forms.frm00Main.StatusLabel1.Text)
+
+        ' PC and phone pages of 中山1R, the graph of each of its 8 runners, the day's index page
+        Assert.Contains("ミナトノヒカリ", File.ReadAllText(day & "J06-1212-01R.html", Text.Encoding.GetEncoding("shift_jis")))
+        Assert.Contains("<img src=""graphJ060108.jpg""", File.ReadAllText(day & "SP/J06_1212-01R.html"))
+        Assert.Equal(8, Directory.GetFiles(day & "SP", "graphJ0601*.jpg").Length)
+        Assert.Contains("<A href='J06-1212-01R.html'", File.ReadAllText(day & "jraindex.html", Text.Encoding.GetEncoding("shift_jis")))
+        ' the venue PDF: cover with the legend, race card, graph
+        Assert.Equal(3, New iTextSharp.text.pdf.PdfReader(day & "Jnakayama261212.pdf").NumberOfPages)
+        ' the shop copies
+        For Each f As String In {"Jnakayama1212.pdf", "Jnakayama1212-LastR.pdf", "IconJRA.jpeg", "ListZyo.txt"}
+            Assert.True(File.Exists(drive & "/VB/Shop/pdfJra/" & f), f)
+        Next
+        Assert.Contains("12月12日(土)【JRA中山競馬】", File.ReadAllText(drive & "/VB/Shop/TwitterZenba/ZenbaOut.txt"))
+        ' one T_Rana row per race, with the top-ranked runner; a second patrol of the day updates it
+        Assert.Equal({"Ｊ中山202612121 6"}, RanaCodes())
+        Kanri().Show()
+        Kanri().TextBox1.Text = "2026/12/12"
+        TestApp.Answering(AddressOf Kanri().Button1.PerformClick, Enumerable.Repeat(CObj(DialogResult.OK), 12).ToArray())
+        Assert.Equal({"Ｊ中山202612121 6"}, RanaCodes())
+    End Sub
+
+    <Fact>
+    Public Sub PeriodPatrolRunsEachMeetingDayWithoutAMessagePerDay()
+        Dim cmd As New OleDb.OleDbCommand With {.Connection = New OleDb.OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & F_appPath() & "\narbase.dat"),
+            .CommandText = "INSERT INTO T_kaisai (Year, MonthDay, JyoCD, Kaiji, Nichiji) VALUES (?, ?, ?, ?, ?)"}
+        For Each v As String In {"2026", "1129", "05", "05", "08"}
+            cmd.Parameters.AddWithValue("@p", v)
+        Next
+        cmd.Connection.Open()
+        cmd.ExecuteNonQuery()
+        cmd.Connection.Close()
+
+        Kanri().Show()
+        Kanri().TextBox3.Text = "2026/11/01"
+        Kanri().TextBox4.Text = "2026/12/31"
+        Assert.Equal(refused.Concat(refused),
+                     TestApp.Answering(AddressOf Kanri().Button2.PerformClick, Enumerable.Repeat(CObj(DialogResult.OK), 22).ToArray()))
+        Assert.True(File.Exists(drive & "/VB/JraSpAnalyzerGOLD/認証/261129/Jtokyo261129.pdf"))
+        Assert.True(File.Exists(drive & "/VB/JraSpAnalyzerGOLD/認証/261212/Jnakayama261212.pdf"))
+        Assert.Equal(2, RanaCodes().Count)
+    End Sub
+End Class
