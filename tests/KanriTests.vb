@@ -118,4 +118,59 @@ Public Class KanriTests
         Assert.True(File.Exists(drive & "/VB/JraSpAnalyzerGOLD/認証/261212/Jnakayama261212.pdf"))
         Assert.Equal(2, RanaCodes().Count)
     End Sub
+    Private Shared Function Query(ByVal db As String, ByVal sql As String, ByVal ParamArray cols() As String) As List(Of String)
+        Query = New List(Of String)
+        Dim cn As New ADODB.Connection
+        cn.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & db)
+        Dim rs As New ADODB.Recordset
+        rs.Open(sql, cn, ADODB.CursorTypeEnum.adOpenKeyset, ADODB.LockTypeEnum.adLockOptimistic)
+        Do Until rs.EOF
+            Query.Add(String.Join(" ", cols.Select(Function(c) If(TypeOf rs.Fields(c).Value Is Single, Format(rs.Fields(c).Value, "0.00"), CStr(rs.Fields(c).Value)))))
+            rs.MoveNext()
+        Loop
+        rs.Close()
+        cn.Close()
+    End Function
+
+    <Fact>
+    Public Sub GoldInfoFileIsBuiltFromTheYearsRaces()
+        ' the master file's class mean times of the sample's two 東京 races, and its rows for those days
+        Dim moto As String = drive & "/VB/NarTipsterGOLD/DB/motofile.mdb"
+        Dim cmd As New OleDb.OleDbCommand With {.Connection = New OleDb.OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & moto)}
+        cmd.Connection.Open()
+        cmd.CommandText = "INSERT INTO T_avetime (A_zyo, A_class, A_kyori, A_siba, A_sin_kyu, A_time) VALUES ('05', ?, ?, 0, 0, ?)"
+        For Each v As Object() In {New Object() {"未勝利2歳", 1400, 86.0!}, New Object() {"未勝利2歳", 1600, 99.0!}}
+            cmd.Parameters.Clear()
+            For Each x As Object In v
+                cmd.Parameters.AddWithValue("@p", x)
+            Next
+            cmd.ExecuteNonQuery()
+        Next
+        cmd.CommandText = "INSERT INTO T_sisuu (S_date, S_zyo, S_siba) VALUES (?, '05', 0)"
+        For Each d As Date In {#11/22/2026#, #11/29/2026#}
+            cmd.Parameters.Clear()
+            cmd.Parameters.AddWithValue("@d", d)
+            cmd.ExecuteNonQuery()
+        Next
+        cmd.Connection.Close()
+
+        Dim steps As New List(Of String)
+        Kanri().Show()
+        Kanri().cmbTarNen.Text = "2026"
+        AddHandler Kanri().StatusLabel1.TextChanged, Sub(o, e) steps.Add(Left(Kanri().StatusLabel1.Text, 1))
+        Assert.Empty(TestApp.Answering(AddressOf Kanri().Button3.PerformClick))
+        Assert.Equal({"①", "②", "③", "④", "⑤"}, steps.Distinct().Take(5))
+        Assert.Equal("complete!!", Kanri().StatusLabel1.Text)
+
+        ' the races with results (中山 12/12 has none yet): mean time of 2nd-4th (99.5 99.7 99.9; 86.0 86.3 86.5)
+        ' and its difference from the class mean; the day's variant is their mean
+        Assert.Equal({"202605050602 99.70 0.70", "202605050801 86.27 0.27"},
+                     Query(drive & "/VB/JraSpAnalyzerGOLD/DB/jra_data.mdb", "SELECT * FROM T_Rdata ORDER BY R_code", "R_code", "R_time", "R_sisuu"))
+        Assert.Equal({"0.70 1 1", "0.27 2 1"},
+                     Query(moto, "SELECT * FROM T_sisuu WHERE S_zyo = '05' AND S_siba = 0 ORDER BY S_date", "S_sisuu", "S_baba", "S_taisyo"))
+        ' the Gold info file: the master stamped today, opening as a narbase database
+        Dim nar As String = drive & "/VB/NarTipsterGOLD/情報ファイル/GOLD情報ファイル" & Format(Now, "yyMMdd") & ".nar"
+        Assert.Equal({CStr(Today)}, Query(nar, "SELECT * FROM version", "newDate"))
+        Assert.Empty(Query(nar, "SELECT * FROM T_kaisai", "Year"))
+    End Sub
 End Class
