@@ -134,4 +134,17 @@ CREATE TABLE UMA_RACE (
   Jyuni2c TEXT NOT NULL DEFAULT '',
   Jyuni3c TEXT NOT NULL DEFAULT '',
   Jyuni4c TEXT NOT NULL DEFAULT '',
-  PRIMARY KEY (Year, MonthDay, JyoCD, Kaiji, Nichiji, RaceNum, Umaban, KettoNum));
+  PRIMARY KEY (Year, MonthDay, JyoCD, Kaiji, Nichiji, RaceNum, KettoNum));
+
+-- YS: meeting schedule (ZclsImportYS writes it, Module28 writeDateToTsisuu reads it)
+CREATE TABLE SCHEDULE (
+  RecordSpec TEXT NOT NULL DEFAULT '',
+  DataKubun TEXT NOT NULL DEFAULT '',
+  MakeDate TEXT NOT NULL DEFAULT '',
+  Year TEXT NOT NULL DEFAULT '',
+  MonthDay TEXT NOT NULL DEFAULT '',
+  JyoCD TEXT NOT NULL DEFAULT '',
+  Kaiji TEXT NOT NULL DEFAULT '',
+  Nichiji TEXT NOT NULL DEFAULT '',
+  YoubiCD TEXT NOT NULL DEFAULT '',
+  PRIMARY KEY (Year, MonthDay, JyoCD, Kaiji, Nichiji));
