@@ -168,6 +168,8 @@ Module Module12
         Next
         frm00Main.DataGridView1(2, tarNo).Style.BackColor = Color.LightBlue
         frm00Main.DataGridView1(3, tarNo).Style.BackColor = Color.LightBlue
+        ' Mono repaints no cell for a Style change
+        frm00Main.DataGridView1.Invalidate()
 
         On Error GoTo 0
     End Sub
@@ -185,8 +187,6 @@ Module Module12
             .RowHeadersVisible = False
             .ColumnHeadersVisible = False
             .ReadOnly = True
-            .DefaultCellStyle.SelectionBackColor = Color.LightBlue
-            .DefaultCellStyle.SelectionForeColor = Color.Blue
             .DefaultCellStyle.Font = New Font("MSゴシック", 9)
 
             .Item(0, 0).Value = "枠"
@@ -200,6 +200,7 @@ Module Module12
                 .Item(2, i).Value = sirusi(i)
                 .Item(3, i).Value = U_name(i)
             Next
+            .AutoResizeColumns(DataGridViewAutoSizeColumnsMode.AllCells)
         End With
 
     End Sub

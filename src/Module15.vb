@@ -96,6 +96,8 @@ Module Module15
         For i = 1 To 9
             frm00Main.gridBunsekiT.Columns(i + 3).HeaderText = Format(anaKyori(i), "#m")
         Next
+        frm00Main.gridBunseki.AutoResizeColumns(DataGridViewAutoSizeColumnsMode.AllCells)
+        frm00Main.gridBunsekiT.AutoResizeColumns(DataGridViewAutoSizeColumnsMode.AllCells)
 
     End Sub
 

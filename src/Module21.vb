@@ -274,6 +274,13 @@ errShori:
         ' Sizes are fitted only after all text is set.
         frm00Main.gridTaisen.AutoResizeColumns(DataGridViewAutoSizeColumnsMode.AllCells)
         frm00Main.gridTaisen.AutoResizeRows(DataGridViewAutoSizeRowsMode.AllCells)
+        ' Mono sizes rows and headers to the text alone and then draws no text that does not fit inside the
+        ' cell's borders and margins (the bold names, the 2nd/3rd header lines): give them that room.
+        frm00Main.gridTaisen.AutoResizeColumnHeadersHeight()
+        frm00Main.gridTaisen.ColumnHeadersHeight = frm00Main.gridTaisen.ColumnHeadersHeight + 4
+        For q1 = 0 To R_tousuu
+            frm00Main.gridTaisen.Rows(q1).Height = frm00Main.gridTaisen.Rows(q1).Height + 4
+        Next q1
     End Sub
 
 End Module
