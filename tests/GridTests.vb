@@ -51,11 +51,6 @@ Public Class GridTests
         U_sisuu(u, k) = sisuu : U_sisuu3f(u, k) = sisuu / 2 : U_waku(u, k) = u
     End Sub
 
-    ' The form's own event handler, as a click on the (hidden) form would call it.
-    Private Shared Sub Handler(f As frm00Main, name As String, e As EventArgs)
-        GetType(frm00Main).GetMethod(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, {f, e})
-    End Sub
-
     Public Sub Dispose() Implements IDisposable.Dispose
         booKanri = False
     End Sub
@@ -76,7 +71,7 @@ Public Class GridTests
     Public Sub RowClickDrawsThatRunner()
         Dim f As frm00Main = ShowRace()
         f.DataGridView1.CurrentCell = f.DataGridView1(3, 3)
-        Handler(f, "DataGridView1_CellClick", New DataGridViewCellEventArgs(3, 3))
+        TestApp.Handler(f, "DataGridView1_CellClick", New DataGridViewCellEventArgs(3, 3))
         Assert.Equal(3, nowUno)
         Assert.Equal(Color.LightBlue, f.DataGridView1(3, 3).Style.BackColor)
         Assert.Equal(Color.White, f.DataGridView1(3, 1).Style.BackColor)
@@ -92,12 +87,12 @@ Public Class GridTests
         Assert.Equal(F_time(96.5F), f.gridBunsekiT(8, 2).Value)
 
         f.cmbSiba.SelectedItem = "D"
-        Handler(f, "Button3_Click", EventArgs.Empty)
+        TestApp.Handler(f, "Button3_Click", EventArgs.Empty)
         Assert.Equal(0.0, CDbl(f.gridBunseki(7, 0).Value))
         Assert.Equal(60.0, CDbl(f.gridBunseki(7, 2).Value))
 
         f.cmbKikanT.SelectedItem = "3ヶ月以内"
-        Handler(f, "Button2_Click_1", EventArgs.Empty)
+        TestApp.Handler(f, "Button2_Click_1", EventArgs.Empty)
         Assert.Equal(F_time(94.0F), f.gridBunsekiT(8, 0).Value)
         Assert.Equal("", f.gridBunsekiT(8, 2).Value)
     End Sub
