@@ -9,19 +9,14 @@ Public Class AdminPublishTests
     Implements IDisposable
 
     ' One drive folder for the whole run: Module23/24 take their folders from F_kanriDrive() once.
-    Private Shared ReadOnly Drive As String = MakeDrive()
-
-    ' What tools/kanri.sh makes: the shipped tree copied, the font link.
-    Private Shared Function MakeDrive() As String
-        Dim d As String = Path.Combine(Path.GetTempPath(), "tipster-kanri-" & Guid.NewGuid.ToString("N"))
-        FileIO.FileSystem.CopyDirectory(Path.Combine(F_myPath(), "admin"), d)
-        Directory.CreateDirectory(Path.Combine(d, "windows/fonts"))
-        Process.Start("ln", "-s /usr/share/fonts/truetype/wqy/wqy-zenhei.ttc " & Path.Combine(d, "windows/fonts/msgothic.ttc")).WaitForExit()
-        Return d
-    End Function
+    Private Shared ReadOnly Drive As String = TestApp.AdminDrive()
 
     Public Sub New()
         TestApp.Fresh()
+        NameDrive()
+    End Sub
+
+    Private Shared Sub NameDrive()
         Call New cIni(F_appPath() & "\Jra.ini").SetIniString("SpAnalyzer", "KanriDrive", Drive)
     End Sub
 
@@ -37,16 +32,17 @@ Public Class AdminPublishTests
         Return Path.Combine(Drive, p)
     End Function
 
-    ' GridTests' race (1R) with a fourth runner, a newcomer marked △: the SNS texts read the first four
-    ' rows of the analysis grid.
+    ' GridTests' race (1R) with a fourth runner, a newcomer, and the marks ◎○▲△: the SNS texts read the
+    ' first four rows of the analysis grid.
     Private Shared Function ShowRace4() As frm00Main
         Dim f As frm00Main = GridTests.ShowRace()
+        NameDrive()
         R_tousuu = 4
         R_no = 1
         R_name = "サンプル特別"
         U_waku(4, 0) = 4
         U_name(4) = "デルタ"
-        sirusi(4) = "△"
+        sirusi(1) = "◎" : sirusi(2) = "○" : sirusi(3) = "▲" : sirusi(4) = "△"
         drawPrintBacyu()
         writeGraphGrid()
         iniBunseki()

@@ -10,7 +10,7 @@ Imports System.Linq
 Public Class KanriTests
     Implements IDisposable
 
-    Private ReadOnly drive As String = Path.Combine(Path.GetTempPath(), "tipster-kanri-" & Guid.NewGuid.ToString("N"))
+    Private ReadOnly drive As String = TestApp.AdminDrive()
     Private ReadOnly refused As IEnumerable(Of String) = Enumerable.Repeat("Gold情報ファイルを更新してください。", 11)
 
     Private Shared Function Sample(ByVal name As String) As String
@@ -39,9 +39,6 @@ Public Class KanriTests
         Next
         cn.Close()
 
-        FileIO.FileSystem.CopyDirectory(Path.Combine(F_myPath(), "admin"), drive)
-        Directory.CreateDirectory(Path.Combine(drive, "windows/fonts"))
-        Process.Start("ln", "-s /usr/share/fonts/truetype/wqy/wqy-zenhei.ttc " & Path.Combine(drive, "windows/fonts/msgothic.ttc")).WaitForExit()
         File.WriteAllText(Path.Combine(F_myPath(), "00kanri.id"), "")
         Module6.subKanri()
     End Sub

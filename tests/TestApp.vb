@@ -47,6 +47,15 @@ Friend Module TestApp
         Return seen
     End Function
 
+    ''' <summary>A new administrator's drive folder, made as tools/kanri.sh makes it: the shipped tree, the font link.</summary>
+    Public Function AdminDrive() As String
+        Dim d As String = Path.Combine(Path.GetTempPath(), "tipster-kanri-" & Guid.NewGuid.ToString("N"))
+        FileIO.FileSystem.CopyDirectory(Path.Combine(F_myPath(), "admin"), d)
+        Directory.CreateDirectory(Path.Combine(d, "windows/fonts"))
+        Process.Start("ln", "-s /usr/share/fonts/truetype/wqy/wqy-zenhei.ttc " & Path.Combine(d, "windows/fonts/msgothic.ttc")).WaitForExit()
+        Return d
+    End Function
+
     ''' <summary>Calls one of the main form's own event handlers, as the click on its control does.</summary>
     Public Sub Handler(ByVal f As frm00Main, ByVal name As String, ByVal e As EventArgs)
         GetType(frm00Main).GetMethod(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, {f, e})
