@@ -1,12 +1,13 @@
 #!/usr/bin/env bash
-# Starts what the program and the tests need here: an X display (when none is set) and the
-# cups-pdf printer queue (the default printer; printed pages land as PDFs in ~/PDF).
+# Starts what the program and the tests need here: an X display with a window manager (when none is
+# set) and the cups-pdf printer queue (the default printer; printed pages land as PDFs in ~/PDF).
 # Source it: `. tools/services.sh`.
 if [ -z "$DISPLAY" ]; then
   export DISPLAY=:90
   if ! xdpyinfo -display "$DISPLAY" >/dev/null 2>&1; then
     Xvfb "$DISPLAY" -screen 0 1400x1000x24 >/dev/null 2>&1 &
     for i in $(seq 1 50); do xdpyinfo -display "$DISPLAY" >/dev/null 2>&1 && break; sleep 0.2; done
+    openbox >/dev/null 2>&1 &
   fi
 fi
 if ! lpstat -r >/dev/null 2>&1; then
