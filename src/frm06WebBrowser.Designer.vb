@@ -22,7 +22,7 @@ Partial Class frm06WebBrowser
     'コード エディターを使って変更しないでください。
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
-        Me.WebBrowser1 = New System.Windows.Forms.WebBrowser()
+        Me.WebBrowser1 = New HttpWebBrowser()
         Me.SuspendLayout()
         '
         'WebBrowser1
@@ -46,5 +46,5 @@ Partial Class frm06WebBrowser
         Me.ResumeLayout(False)
 
     End Sub
-    Friend WithEvents WebBrowser1 As System.Windows.Forms.WebBrowser
+    Friend WithEvents WebBrowser1 As HttpWebBrowser
 End Class
