@@ -161,7 +161,7 @@ Module Module7
         cnn.Close()
         '//-------
 
-        funTarUrl = "https://keiba.yahoo.co.jp/race/denma/" _
+        funTarUrl = New cIni(F_appPath() & "\Jra.ini").GetIniString("SpAnalyzer", "SyutubaUrl", "https://keiba.yahoo.co.jp/race/denma/") _
             & Format(tarDate, "yy") & strZyoCode & strHa1 & strHa2 & Format(tarRace, "00") & "/"
 
 
@@ -643,7 +643,7 @@ Err_AA04:
             ' as the horse ID.
             num_tmp = InStr(1, strMotoTxt(waku_tmp + cnt - 1, retu_tmp - 1), moji1)
             moji_tmp = Mid(strMotoTxt(waku_tmp + cnt - 1, retu_tmp - 1), num_tmp + Len(moji1), 10)
-            U_url(cnt) = "http://db.netkeiba.com/horse/" & moji_tmp & "/"
+            U_url(cnt) = New cIni(F_appPath() & "\Jra.ini").GetIniString("SpAnalyzer", "UmaUrl", "http://db.netkeiba.com/horse/") & moji_tmp & "/"
 
         Next
 
