@@ -171,6 +171,9 @@ Module Module29
 			frm05Kaisai.Label1.Text = Year & "/" & Mid(MonthDay, 1, 2) & "/" & Mid(MonthDay, 3, 2) & F_chengeYoubi(CDate(Year & "/" & Mid(MonthDay, 1, 2) & "/" & Mid(MonthDay, 3, 2)))
 			
 			If i > 0 Then
+				' Mono: a row made before ColumnCount grew keeps one cell, and the new-row drops its values.
+				.AllowUserToAddRows = False
+				.Rows.Clear()
 				frm05Kaisai.gridKaisai.RowCount = i
 				
 				endRow = 0
