@@ -12,7 +12,7 @@ exe="$here/../../src/bin/Debug/net48"
 # appFolderCheck fills only a folder it creates itself: do here what it does for a new folder.
 if [ ! -d "$app" ]; then
   mkdir -p "$app"
-  cp "$exe/narbase.dat" "$exe/JraVanDB.mdb" "$exe/kaisai.mdb" "$app/"
+  cp "$exe/narbase.dat" "$exe/JraVanDB.mdb" "$exe/kaisai.mdb" "$exe/CodeTable.csv" "$app/"
 fi
 sqlite3 "$app/narbase.dat" < "$here/narbase.sql"
 ini="$app/Jra.ini"
