@@ -96,6 +96,7 @@ Module Module7
         End If
 
         R_zyo = "Ｊ" & tarZyo
+        R_no = tarRace
         ' For example, venue 東京, 2020/05/03 and race 11 give "Ｊ東京2020050311". The race number is
         ' not padded, so codes differ in length.
         R_code = R_zyo & Format(tarDate, "yyyyMMdd") & tarRace
