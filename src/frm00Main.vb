@@ -179,7 +179,7 @@ Public Class frm00Main
     Private Sub LinkLabel1_LinkClicked(sender As System.Object, e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles LinkLabel1.LinkClicked
 
         LinkLabel1.LinkVisited = True
-        Process.Start("http://www.racing-tools.example/")
+        Process.Start("xdg-open", "http://www.racing-tools.example/")
 
 
     End Sub
@@ -479,7 +479,7 @@ Public Class frm00Main
     End Sub
 
     Private Sub オンラインマニュアルToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles オンラインマニュアルToolStripMenuItem.Click
-        System.Diagnostics.Process.Start("http://www.racing-tools.example/goldmanual.html")
+        System.Diagnostics.Process.Start("xdg-open", "http://www.racing-tools.example/goldmanual.html")
     End Sub
 
     Private Sub ToolStripButton1_Click_1(sender As System.Object, e As System.EventArgs) Handles ToolStripButton1.Click

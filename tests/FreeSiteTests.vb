@@ -1,4 +1,3 @@
-Imports System.Runtime.CompilerServices
 
 ''' <summary>
 ''' Free-site mode: a race read from the sample site (tests/site, served by busybox httpd on a loopback
@@ -11,7 +10,7 @@ Public Class FreeSiteTests
     Private ReadOnly server As Process
 
     Public Sub New()
-        Dim site As String = SiteFolder()
+        Dim site As String = Sample("site")
         Dim app As String = TestApp.Fresh()
         Module6.subSetConst()
         Process.Start(New ProcessStartInfo("sqlite3", """" & app.Replace("\", "/") & "/narbase.dat"" "".read " & site & "/narbase.sql""") With {.UseShellExecute = False}).WaitForExit()
@@ -34,10 +33,6 @@ Public Class FreeSiteTests
         server.Kill()
         server.WaitForExit()
     End Sub
-
-    Private Shared Function SiteFolder(<CallerFilePath> Optional ByVal here As String = "") As String
-        Return Path.Combine(Path.GetDirectoryName(here), "site")
-    End Function
 
     <Fact>
     Public Sub RaceIsReadFromTheSiteWithIndexes()

@@ -6,24 +6,26 @@ Imports System.Text
 ''' </summary>
 Public Class JvTests
 
-    Private Shared Function Sample(ByVal name As String) As String
-        Dim d As String = AppDomain.CurrentDomain.BaseDirectory
-        Do Until File.Exists(Path.Combine(d, "Tests.vbproj"))
-            d = Path.GetDirectoryName(d.TrimEnd(Path.DirectorySeparatorChar))
-        Loop
-        Return Path.Combine(d, name)
-    End Function
-
-    ' A fresh app folder in JRA-VAN mode, set up as frm00Main_Load sets it up.
-    Private Shared Sub StartVan()
+    ' A fresh app folder in JRA-VAN mode (and the Jra.ini lines given), set up as frm00Main_Load sets it up.
+    Friend Shared Sub StartVan(Optional ByVal ini As String = "")
         TestApp.Fresh()
-        File.WriteAllText(Module5.F_appPath() & "\Jra.ini", "[SpAnalyzer]" & vbCrLf & "Site=VAN" & vbCrLf)
+        File.WriteAllText(Module5.F_appPath() & "\Jra.ini", "[SpAnalyzer]" & vbCrLf & "Site=VAN" & vbCrLf & ini)
         ' Module2 builds this once per process; the program has one app folder, the tests one per test.
         Module2.strConnectString = "Provider=Microsoft.Jet.OLEDB.4.0; Data Source=" & Module5.F_appPath() & "\JraVanDB.mdb;Persist Security Info=True;Jet OLEDB:Database Password="
         Environment.SetEnvironmentVariable("JVLINK_DATA_DIR", Sample("JvData"))
         Module6.modVanHantei()
         Module6.subSetConst()
         Module6.subSetKigen()
+    End Sub
+
+    ' The DataLab load of the sample, and its meeting, mean times and track variants in narbase.dat.
+    Friend Shared Sub LoadSample()
+        TestApp.Answering(AddressOf Module25.modLoadDataLab, DialogResult.OK)
+        Dim cn As ADODB.Connection = Open("narbase.dat")
+        For Each sql As String In File.ReadAllLines(Sample("JvNarbase.sql"))
+            If sql.StartsWith("INSERT") Then cn.Execute(sql)
+        Next
+        cn.Close()
     End Sub
 
     Private Shared Function Open(ByVal db As String) As ADODB.Connection
@@ -56,12 +58,7 @@ Public Class JvTests
     <Fact>
     Public Sub ReadingRace1FillsRunnersHistoriesAndIndexes()
         StartVan()
-        TestApp.Answering(AddressOf Module25.modLoadDataLab, DialogResult.OK)
-        Dim cn As ADODB.Connection = Open("narbase.dat")
-        For Each sql As String In File.ReadAllLines(Sample("JvNarbase.sql"))
-            If sql.StartsWith("INSERT") Then cn.Execute(sql)
-        Next
-        cn.Close()
+        LoadSample()
 
         Assert.True(Module26.funRaceReadJRA("中山", #12/12/2026#, 1))
         Assert.Equal(8, R_tousuu)

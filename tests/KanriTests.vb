@@ -13,31 +13,11 @@ Public Class KanriTests
     Private ReadOnly drive As String = TestApp.AdminDrive()
     Private ReadOnly refused As IEnumerable(Of String) = Enumerable.Repeat("Gold情報ファイルを更新してください。", 11)
 
-    Private Shared Function Sample(ByVal name As String) As String
-        Dim d As String = AppDomain.CurrentDomain.BaseDirectory
-        Do Until File.Exists(Path.Combine(d, "Tests.vbproj"))
-            d = Path.GetDirectoryName(d.TrimEnd(Path.DirectorySeparatorChar))
-        Loop
-        Return Path.Combine(d, name)
-    End Function
-
     ' JRA-VAN mode as frm00Main_Load sets it up, the sample loaded and its meeting in narbase.dat; the
     ' administrator's drive made as tools/kanri.sh makes it and named in Jra.ini; 00kanri.id beside the exe.
     Public Sub New()
-        TestApp.Fresh()
-        File.WriteAllText(F_appPath() & "\Jra.ini", "[SpAnalyzer]" & vbCrLf & "Site=VAN" & vbCrLf & "KanriDrive=" & drive & vbCrLf)
-        Module2.strConnectString = "Provider=Microsoft.Jet.OLEDB.4.0; Data Source=" & F_appPath() & "\JraVanDB.mdb;Persist Security Info=True;Jet OLEDB:Database Password="
-        Environment.SetEnvironmentVariable("JVLINK_DATA_DIR", Sample("JvData"))
-        Module6.modVanHantei()
-        Module6.subSetConst()
-        Module6.subSetKigen()
-        TestApp.Answering(AddressOf Module25.modLoadDataLab, DialogResult.OK)
-        Dim cn As New ADODB.Connection
-        cn.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & F_appPath() & "\narbase.dat")
-        For Each sql As String In File.ReadAllLines(Sample("JvNarbase.sql"))
-            If sql.StartsWith("INSERT") Then cn.Execute(sql)
-        Next
-        cn.Close()
+        JvTests.StartVan("KanriDrive=" & drive & vbCrLf)
+        JvTests.LoadSample()
 
         File.WriteAllText(Path.Combine(F_myPath(), "00kanri.id"), "")
         Module6.subKanri()
@@ -53,17 +33,7 @@ Public Class KanriTests
     End Function
 
     Private Function RanaCodes() As List(Of String)
-        RanaCodes = New List(Of String)
-        Dim cn As New ADODB.Connection
-        cn.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & drive & "/VB/JraSpAnalyzerGOLD/DB/JraRana.mdb")
-        Dim rs As New ADODB.Recordset
-        rs.Open("SELECT * FROM T_Rana ORDER BY R_code", cn, ADODB.CursorTypeEnum.adOpenKeyset, ADODB.LockTypeEnum.adLockOptimistic)
-        Do Until rs.EOF
-            RanaCodes.Add(CStr(rs.Fields("R_code").Value) & " " & CStr(rs.Fields("R_ana1").Value))
-            rs.MoveNext()
-        Loop
-        rs.Close()
-        cn.Close()
+        Return Query(drive & "/VB/JraSpAnalyzerGOLD/DB/JraRana.mdb", "SELECT * FROM T_Rana ORDER BY R_code", "R_code", "R_ana1")
     End Function
 
     <Fact>

@@ -47,6 +47,15 @@ Friend Module TestApp
         Return seen
     End Function
 
+    ''' <summary>A file or folder of the tests' sample data (beside Tests.vbproj).</summary>
+    Public Function Sample(ByVal name As String) As String
+        Dim d As String = AppDomain.CurrentDomain.BaseDirectory
+        Do Until File.Exists(Path.Combine(d, "Tests.vbproj"))
+            d = Path.GetDirectoryName(d.TrimEnd(Path.DirectorySeparatorChar))
+        Loop
+        Return Path.Combine(d, name)
+    End Function
+
     ''' <summary>A new administrator's drive folder, made as tools/kanri.sh makes it: the shipped tree, the font link.</summary>
     Public Function AdminDrive() As String
         Dim d As String = Path.Combine(Path.GetTempPath(), "tipster-kanri-" & Guid.NewGuid.ToString("N"))
