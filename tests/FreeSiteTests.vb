@@ -6,7 +6,7 @@
 Public Class FreeSiteTests
     Implements IDisposable
 
-    Private Const Port As Integer = 18104
+    Private Shared ReadOnly Port As Integer = FreePort()
     Private ReadOnly server As Process
 
     Public Sub New()
@@ -28,6 +28,14 @@ Public Class FreeSiteTests
             End Try
         Next
     End Sub
+
+    ' A loopback port that nothing listens on, so that two test runs on one machine do not meet.
+    Private Shared Function FreePort() As Integer
+        Dim l As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        l.Start()
+        FreePort = CType(l.LocalEndpoint, Net.IPEndPoint).Port
+        l.Stop()
+    End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
         server.Kill()
