@@ -12,8 +12,10 @@ setKeys() {
     sed -i "/^\[SpAnalyzer\]/Ia ${kv}\r" "$ini"
   done
 }
+# one writer at a time (the start command may set keys from more than one script)
+lockedSet() { ( flock 9; setKeys "$@" ) 9>/tmp/tipsterGOLD-ini.lock; }
 if [ -f "$app/CodeTable.csv" ]; then
-  setKeys "$@"
+  lockedSet "$@"
 else
-  ( for i in $(seq 1 600); do [ -f "$app/CodeTable.csv" ] && break; sleep 1; done; sleep 2; setKeys "$@" ) >/dev/null 2>&1 &
+  ( for i in $(seq 1 600); do [ -f "$app/CodeTable.csv" ] && break; sleep 1; done; sleep 2; lockedSet "$@" ) >/dev/null 2>&1 &
 fi
