@@ -12,6 +12,7 @@ Public Class FreeSiteTests
     Public Sub New()
         Dim site As String = Sample("site")
         Dim app As String = TestApp.Fresh()
+        Module6.modVanHantei()
         Module6.subSetConst()
         Process.Start(New ProcessStartInfo("sqlite3", """" & app.Replace("\", "/") & "/narbase.dat"" "".read " & site & "/narbase.sql""") With {.UseShellExecute = False}).WaitForExit()
         Dim ini As New cIni(app & "\Jra.ini")
@@ -87,7 +88,7 @@ Public Class FreeSiteTests
 
         Dim grid As DataGridView = f.gridKaisai
         grid.CurrentCell = grid.Item(1, 0)
-        GetType(DataGridView).GetMethod("OnCellClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(grid, {New DataGridViewCellEventArgs(1, 0)})
+        Assert.Empty(Answering(Sub() GetType(DataGridView).GetMethod("OnCellClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(grid, {New DataGridViewCellEventArgs(1, 0)})))
 
         Assert.Equal(8, R_tousuu)
         Assert.Equal("2026/12/13 Ｊ中山", Format(R_date, "yyyy/MM/dd") & " " & R_zyo)

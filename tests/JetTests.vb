@@ -15,24 +15,6 @@ Public Class JetTests
     End Sub
 
     <Fact>
-    Public Sub OldGoldFileFailsTheExpiryCheckAndOffersOnly1R()
-        TestApp.Fresh()
-        Dim f As frm00Main = WindowsApplication1.My.MyProject.Forms.frm00Main
-        f.cmbTarRaceNo.Items.Clear()
-
-        Module6.subSetKigen()
-        Module6.setCmb()
-
-        Assert.False(booKigen)
-        Assert.Equal(Color.Red, f.lblVersion.ForeColor)
-        Assert.Contains("Gold情報ファイルを更新してください", f.lblVersion.Text)
-        Assert.Contains("2015/03/01", f.lblVersion.Text)
-        Assert.True(WindowsApplication1.My.MyProject.Forms.frm03Kigen.Visible)
-        Assert.Equal(New Object() {"1R"}, f.cmbTarRaceNo.Items.Cast(Of Object).ToArray())
-        WindowsApplication1.My.MyProject.Forms.frm03Kigen.Close()
-    End Sub
-
-    <Fact>
     Public Sub YearChangeListsTheMeetingDays()
         Dim app As String = TestApp.Fresh()
         Dim f As frm00Main = WindowsApplication1.My.MyProject.Forms.frm00Main

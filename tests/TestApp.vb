@@ -13,8 +13,8 @@ Friend Module TestApp
 
     ''' <summary>
     ''' Runs the action while a timer answers each modal window that opens, in order: a DialogResult closes
-    ''' it with that result; a String is typed as the file name of a file dialog, which is then accepted.
-    ''' Returns the texts of the message boxes seen.
+    ''' it with that result; a String is typed as the file name of a file dialog, which is then accepted;
+    ''' one more is cancelled. Returns the texts of the message boxes seen.
     ''' </summary>
     Public Function Answering(ByVal action As Action, ByVal ParamArray answers() As Object) As List(Of String)
         Dim queue As New Queue(Of Object)(answers)
@@ -22,10 +22,11 @@ Friend Module TestApp
         Dim t As New Timer With {.Interval = 100}
         AddHandler t.Tick, Sub()
                                For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
-                                   If f.Modal AndAlso f.Visible AndAlso queue.Count > 0 Then
+                                   If f.Modal AndAlso f.Visible Then
                                        Dim text = f.GetType.GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
                                        If text IsNot Nothing Then seen.Add(CStr(text.GetValue(f)))
-                                       Dim answer As Object = queue.Dequeue()
+                                       ' a window no answer was given for is cancelled, so that the test fails instead of hanging
+                                       Dim answer As Object = If(queue.Count > 0, queue.Dequeue(), DialogResult.Cancel)
                                        If TypeOf answer Is String Then
                                            f.Controls.OfType(Of ComboBox).First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = CStr(answer)
                                            CType(f.AcceptButton, Button).PerformClick()
