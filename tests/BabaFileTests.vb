@@ -14,12 +14,7 @@ Public Class BabaFileTests
         ' the downloaded file: the shipped narbase (old version date) with a meeting of this year
         Dim nar As String = Path.Combine(Path.GetTempPath(), "GOLD情報ファイル" & Guid.NewGuid.ToString("N") & ".nar")
         File.Copy(Path.Combine(Module5.F_myPath(), "narbase.dat"), nar)
-        Dim cn As New OleDb.OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0; Data Source=" & nar)
-        cn.Open()
-        Dim cmd As New OleDb.OleDbCommand With {.Connection = cn, .CommandText = "INSERT INTO T_kaisai (Year, MonthDay, JyoCD, Kaiji, Nichiji) VALUES (?, '0105', '06', '01', '01')"}
-        cmd.Parameters.AddWithValue("", CStr(Now.Year))
-        cmd.ExecuteNonQuery()
-        cn.Close()
+        AddRow(nar, "INSERT INTO T_kaisai (Year, MonthDay, JyoCD, Kaiji, Nichiji) VALUES (?, '0105', '06', '01', '01')", CStr(Now.Year))
 
         Dim seen = Answering(Sub() Handler(f, "馬場情報ファイルの更新ToolStripMenuItem_Click", EventArgs.Empty), nar, DialogResult.OK)
 

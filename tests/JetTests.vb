@@ -2,18 +2,6 @@
 ''' The Jet database stand-in as the program's own start-up and DataLab routines use it.
 ''' </summary>
 Public Class JetTests
-    ''' <summary>Adds a row to a table of a database in the app folder, values as parameters.</summary>
-    Private Shared Sub AddRow(ByVal db As String, ByVal sql As String, ByVal ParamArray values() As String)
-        Dim cn As New OleDb.OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0; Data Source=" & db)
-        cn.Open()
-        Dim cmd As New OleDb.OleDbCommand With {.Connection = cn, .CommandText = sql}
-        For Each v As String In values
-            cmd.Parameters.AddWithValue("", v)
-        Next
-        cmd.ExecuteNonQuery()
-        cn.Close()
-    End Sub
-
     <Fact>
     Public Sub YearChangeListsTheMeetingDays()
         Dim app As String = TestApp.Fresh()

@@ -67,14 +67,7 @@ Public Class KanriTests
 
     <Fact>
     Public Sub PeriodPatrolRunsEachMeetingDayWithoutAMessagePerDay()
-        Dim cmd As New OleDb.OleDbCommand With {.Connection = New OleDb.OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & F_appPath() & "\narbase.dat"),
-            .CommandText = "INSERT INTO T_kaisai (Year, MonthDay, JyoCD, Kaiji, Nichiji) VALUES (?, ?, ?, ?, ?)"}
-        For Each v As String In {"2026", "1129", "05", "05", "08"}
-            cmd.Parameters.AddWithValue("@p", v)
-        Next
-        cmd.Connection.Open()
-        cmd.ExecuteNonQuery()
-        cmd.Connection.Close()
+        TestApp.AddRow(F_appPath() & "\narbase.dat", "INSERT INTO T_kaisai (Year, MonthDay, JyoCD, Kaiji, Nichiji) VALUES (?, ?, ?, ?, ?)", "2026", "1129", "05", "05", "08")
 
         Kanri().Show()
         Kanri().TextBox3.Text = "2026/11/01"
@@ -103,23 +96,12 @@ Public Class KanriTests
     Public Sub GoldInfoFileIsBuiltFromTheYearsRaces()
         ' the master file's class mean times of the sample's two 東京 races, and its rows for those days
         Dim moto As String = drive & "/VB/NarTipsterGOLD/DB/motofile.mdb"
-        Dim cmd As New OleDb.OleDbCommand With {.Connection = New OleDb.OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & moto)}
-        cmd.Connection.Open()
-        cmd.CommandText = "INSERT INTO T_avetime (A_zyo, A_class, A_kyori, A_siba, A_sin_kyu, A_time) VALUES ('05', ?, ?, 0, 0, ?)"
-        For Each v As Object() In {New Object() {"未勝利2歳", 1400, 86.0!}, New Object() {"未勝利2歳", 1600, 99.0!}}
-            cmd.Parameters.Clear()
-            For Each x As Object In v
-                cmd.Parameters.AddWithValue("@p", x)
-            Next
-            cmd.ExecuteNonQuery()
-        Next
-        cmd.CommandText = "INSERT INTO T_sisuu (S_date, S_zyo, S_siba) VALUES (?, '05', 0)"
+        Dim aveSql As String = "INSERT INTO T_avetime (A_zyo, A_class, A_kyori, A_siba, A_sin_kyu, A_time) VALUES ('05', ?, ?, 0, 0, ?)"
+        TestApp.AddRow(moto, aveSql, "未勝利2歳", 1400, 86.0!)
+        TestApp.AddRow(moto, aveSql, "未勝利2歳", 1600, 99.0!)
         For Each d As Date In {#11/22/2026#, #11/29/2026#}
-            cmd.Parameters.Clear()
-            cmd.Parameters.AddWithValue("@d", d)
-            cmd.ExecuteNonQuery()
+            TestApp.AddRow(moto, "INSERT INTO T_sisuu (S_date, S_zyo, S_siba) VALUES (?, '05', 0)", d)
         Next
-        cmd.Connection.Close()
 
         Dim steps As New List(Of String)
         Kanri().Show()

@@ -48,6 +48,18 @@ Friend Module TestApp
         Return seen
     End Function
 
+    ''' <summary>Adds a row to a table of a database file, the values as parameters.</summary>
+    Public Sub AddRow(ByVal db As String, ByVal sql As String, ByVal ParamArray values() As Object)
+        Dim cn As New OleDb.OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0; Data Source=" & db)
+        cn.Open()
+        Dim cmd As New OleDb.OleDbCommand With {.Connection = cn, .CommandText = sql}
+        For Each v As Object In values
+            cmd.Parameters.AddWithValue("", v)
+        Next
+        cmd.ExecuteNonQuery()
+        cn.Close()
+    End Sub
+
     ''' <summary>A file or folder of the tests' sample data (beside Tests.vbproj).</summary>
     Public Function Sample(ByVal name As String) As String
         Dim d As String = AppDomain.CurrentDomain.BaseDirectory
