@@ -10,9 +10,9 @@ if [ -z "$DISPLAY" ]; then
     openbox >/dev/null 2>&1 &
   fi
 fi
-if ! lpstat -r >/dev/null 2>&1; then
+if ! pgrep -x cupsd >/dev/null; then
   cupsd
-  for i in $(seq 1 50); do lpstat -r >/dev/null 2>&1 && break; sleep 0.2; done
+  for i in $(seq 1 50); do LC_ALL=C lpstat -r 2>&1 | grep -q 'not running' || break; sleep 0.2; done
 fi
 if ! lpstat -p PDF >/dev/null 2>&1; then
   lpadmin -p PDF -v cups-pdf:/ -m lsb/usr/cups-pdf/CUPS-PDF_opt.ppd -E 2>/dev/null
