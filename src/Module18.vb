@@ -96,7 +96,7 @@ Module Module18
         strTarget = F_kanriDrive() & "\VB\Shop"
         tarDate = frm02Kanri.TextBox1.Text
         strYoubi = F_chengeYoubi(tarDate)
-        strTarDate = tarDirectori & Format(tarDate, "yyMMdd")
+        strTarDate = tarDirectori & "\" & Format(tarDate, "yyMMdd")
         Dim Fn As String
         System.IO.Directory.CreateDirectory(tarDirectori & "\PDF")
         System.IO.Directory.CreateDirectory(tarDirectori & "\PDF\出力")

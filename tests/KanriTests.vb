@@ -57,11 +57,13 @@ Public Class KanriTests
             Assert.True(File.Exists(drive & "/VB/Shop/pdfJra/" & f), f)
         Next
         Assert.Contains("12月12日(土)【JRA中山競馬】", File.ReadAllText(drive & "/VB/Shop/TwitterZenba/ZenbaOut.txt"))
-        ' one T_Rana row per race, with the top-ranked runner; a second patrol of the day updates it
+        ' one T_Rana row per race, with the top-ranked runner; a second patrol of the day notices the day's
+        ' folder, goes on and updates it
         Assert.Equal({"Ｊ中山202612121 6"}, RanaCodes())
         Kanri().Show()
         Kanri().TextBox1.Text = "2026/12/12"
-        TestApp.Answering(AddressOf Kanri().Button1.PerformClick, Enumerable.Repeat(CObj(DialogResult.OK), 12).ToArray())
+        Assert.Equal("認証ディレクトリが存在します。",
+                     TestApp.Answering(AddressOf Kanri().Button1.PerformClick, Enumerable.Repeat(CObj(DialogResult.OK), 13).ToArray()).First())
         Assert.Equal({"Ｊ中山202612121 6"}, RanaCodes())
     End Sub
 
