@@ -3,7 +3,7 @@
 # race days of tests/ (free-site pages, JV-Data files). KANRI=1 starts it as the administrator.
 set -e
 cd "$(dirname "$0")"
-command -v mono >/dev/null || bash tools/setup.sh
+command -v mono >/dev/null && [ -f /usr/share/fonts/opentype/ipafont-gothic/ipag.ttf ] || bash tools/setup.sh
 . tools/services.sh
 dotnet build src/WindowsApplication1.vbproj
 exe=src/bin/Debug/net48

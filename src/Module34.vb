@@ -905,6 +905,9 @@ defErr:
             frm00Main.gridKensyou(10, j).Value = Format(anaSisuu(j), "###")
 
         Next
+        ' Mono does not apply the grid's AllCells column mode to text set later: the columns are sized once
+        ' all text is set.
+        frm00Main.gridKensyou.AutoResizeColumns(DataGridViewAutoSizeColumnsMode.AllCells)
 
     End Sub
 

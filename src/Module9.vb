@@ -388,6 +388,11 @@ Module Module9
         ' Sizing runs after every cell is filled, so columns and rows fit the multi-line text.
         frm00Main.gridPrintBacyu.AutoResizeColumns(DataGridViewAutoSizeColumnsMode.AllCells)
         frm00Main.gridPrintBacyu.AutoResizeRows(DataGridViewAutoSizeRowsMode.AllCells)
+        ' Mono sizes each row to the text alone and then draws no line that does not fit inside the cell's
+        ' borders and margins: give the rows that room, as drawTaisen does.
+        For i = 0 To R_tousuu - 1
+            frm00Main.gridPrintBacyu.Rows(i).Height = frm00Main.gridPrintBacyu.Rows(i).Height + 6
+        Next i
 
     End Sub
 

@@ -65,6 +65,10 @@ Public Class GridTests
         Assert.Equal("ガンマ", f.gridTaisen(3, 2).Value)
         Assert.Equal("1着 80", f.gridTaisen(7, 0).Value)
         Assert.Equal("2着 78", f.gridTaisen(7, 1).Value)
+        ' Mono draws no line that does not fit: the 馬柱 rows are taller than their text alone, and the
+        ' 指数検証 columns are as wide as their text.
+        Assert.True(f.gridPrintBacyu.Rows(2).Height > f.gridPrintBacyu.Rows(2).GetPreferredHeight(2, DataGridViewAutoSizeRowMode.AllCells, True))
+        Assert.True(f.gridKensyou.Columns(2).Width >= TextRenderer.MeasureText("ガンマ", f.gridKensyou.DefaultCellStyle.Font).Width)
     End Sub
 
     <Fact>

@@ -1,6 +1,7 @@
 #!/usr/bin/env bash
 # Starts what the program and the tests need here: an X display with a window manager (when none is
-# set) and the cups-pdf printer queue (the default printer; printed pages land as PDFs in ~/PDF).
+# set), the cups-pdf printer queue (the default printer; printed pages land as PDFs in ~/PDF) and the
+# font settings of tools/fonts.conf.
 # Source it: `. tools/services.sh`.
 if [ -z "$DISPLAY" ]; then
   export DISPLAY=:90
@@ -18,4 +19,5 @@ if ! lpstat -p PDF >/dev/null 2>&1; then
   lpadmin -p PDF -v cups-pdf:/ -m lsb/usr/cups-pdf/CUPS-PDF_opt.ppd -E 2>/dev/null
 fi
 lpadmin -d PDF
+export FONTCONFIG_FILE="$(cd "$(dirname "${BASH_SOURCE[0]}")" && pwd)/fonts.conf"
 export MONO_IOMAP=all LANG=ja_JP.UTF-8

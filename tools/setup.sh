@@ -3,7 +3,7 @@
 set -e
 export DEBIAN_FRONTEND=noninteractive
 apt-get update
-apt-get install -y mono-complete xvfb x11-utils openbox fonts-noto-cjk fonts-wqy-zenhei xdg-utils procps \
+apt-get install -y mono-complete xvfb x11-utils openbox fonts-noto-cjk fonts-wqy-zenhei fonts-ipafont-gothic xdg-utils procps \
   cups printer-driver-cups-pdf sqlite3 busybox locales imagemagick poppler-utils xdotool
 sed -i 's/^# *ja_JP.UTF-8 UTF-8/ja_JP.UTF-8 UTF-8/' /etc/locale.gen
 locale-gen
