@@ -50,6 +50,7 @@ HtmlChange:
 
         Exit Function
 err1:
+        wc.Dispose()
         Return "err"
     End Function
 
@@ -73,7 +74,7 @@ err1:
             Next L
         Next k
 
-        strHtml = Replace(strHtml, vbCrLf, "") '改行コード削除
+        strHtml = Replace(strHtml, vbCrLf, "") & "" '改行コード削除 (Replace returns Nothing for an empty page)
         strHtml = strHtml.Replace(vbCr, "").Replace(vbLf, "") '条件:改行が入ったデータがあるように感じるため
 
         bchar = Len(strHtml)

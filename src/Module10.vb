@@ -86,8 +86,9 @@ Module Module10
                     U_sisuu3f(i, j) = ((U_AveTime(i, j) * 600 / U_kyori(i, j) - U_3f(i, j)) / U_kyori(i, j) * 1500 + U_babasa(i, j) * 0.4) * 10 + 40
                     U_sisuu3f(i, j) = U_sisuu3f(i, j) + RoundSA + tempSingle * U_kyori(i, j) / 1500
 
-                    ' tempHosei is not reset here. It holds whatever the time block above left,
-                    ' including any scaling, so the order of the two blocks matters.
+                    ' The deduction is taken afresh, as in the time block above, and then scaled by
+                    ' this index.
+                    tempHosei = IIf(Left(U_zyo(i, j), 1) = "Ｊ", 0, 15.6)
                     If U_sisuu3f(i, j) > 60 Then tempHosei = tempHosei * U_sisuu3f(i, j) / 50
                     U_sisuu3f(i, j) = U_sisuu3f(i, j) - tempHosei
                 End If

@@ -155,7 +155,7 @@ Module Module11
             If DateDiff(DateInterval.Day, U_date(tarNo, i), R_date) < tarKikan And Not U_sisuu(tarNo, i) = 0 And U_date(tarNo, i) < R_date Then
                 ' Index 1 counts how many times the running maximum was raised, not how many races
                 ' qualified.
-                If U_sisuu(tarNo, i) > sp Then
+                If U_sisuu02(tarNo, i) > sp Then
                     counter = counter + 1
                     sp = U_sisuu02(tarNo, i)
                 End If
@@ -174,7 +174,7 @@ Module Module11
             ' Slot 0 holds this race's course, distance and surface. Only history matching all
             ' three counts.
             If DateDiff(DateInterval.Day, U_date(tarNo, i), R_date) < tarKikan And Not U_sisuu(tarNo, i) = 0 And U_zyo(tarNo, 0) = U_zyo(tarNo, i) And U_kyori(tarNo, 0) = U_kyori(tarNo, i) And U_siba(tarNo, 0) = U_siba(tarNo, i) And U_date(tarNo, i) < R_date Then
-                If U_sisuu(tarNo, i) > sp Then
+                If U_sisuu02(tarNo, i) > sp Then
                     counter = counter + 1
                     sp = U_sisuu02(tarNo, i)
                 End If
@@ -199,7 +199,7 @@ Module Module11
         For i = 1 To lngMaxRireki
             If DateDiff(DateInterval.Day, U_date(tarNo, i), R_date) < tarMidleKikan And Not U_sisuu(tarNo, i) = 0 And U_zyo(tarNo, 0) = U_zyo(tarNo, i) And
                 U_kyori(tarNo, 0) >= U_kyori(tarNo, i) - 100 And U_kyori(tarNo, 0) <= U_kyori(tarNo, i) + 100 And U_siba(tarNo, 0) = U_siba(tarNo, i) And U_date(tarNo, i) < R_date Then
-                If U_sisuu(tarNo, i) > sp Then
+                If U_sisuu02(tarNo, i) > sp Then
                     counter = counter + 1
                     sp = U_sisuu02(tarNo, i)
                 End If
@@ -215,7 +215,7 @@ Module Module11
         For i = 1 To lngMaxRireki
             If DateDiff(DateInterval.Day, U_date(tarNo, i), R_date) < tarMidleKikan And Not U_sisuu(tarNo, i) = 0 And
                 U_kyori(tarNo, 0) >= U_kyori(tarNo, i) - 300 And U_kyori(tarNo, 0) <= U_kyori(tarNo, i) + 300 And U_siba(tarNo, 0) = U_siba(tarNo, i) And U_date(tarNo, i) < R_date Then
-                If U_sisuu(tarNo, i) > sp Then
+                If U_sisuu02(tarNo, i) > sp Then
                     counter = counter + 1
                     sp = U_sisuu02(tarNo, i)
                 End If
@@ -230,7 +230,7 @@ Module Module11
         sp = 0
         For i = 1 To lngMaxRireki
             If DateDiff(DateInterval.Day, U_date(tarNo, i), R_date) < tarMidleKikan And Not U_sisuu(tarNo, i) = 0 And U_date(tarNo, i) < R_date Then
-                If U_sisuu(tarNo, i) > sp Then
+                If U_sisuu02(tarNo, i) > sp Then
                     counter = counter + 1
                     sp = U_sisuu02(tarNo, i)
                 End If
@@ -422,7 +422,7 @@ Module Module11
 
         ' Insertion keeps the top five in descending order. Ties keep the earlier runner because
         ' the comparisons are strict. Runners with no name or a zero rating are skipped.
-        For U_no = 1 To 16
+        For U_no = 1 To 18
             If Not U_name(U_no) = "" And Not anaSisuu(U_no) = 0 Then
                 sa = anaSisuu(U_no)
                 If sa > Zyuni(1, 1) Then
@@ -573,7 +573,7 @@ err_syori:
             On Error GoTo err_syori
         End If
 
-        For U_no = 1 To 16
+        For U_no = 1 To 18
             If Not U_name(U_no) = "" And Not U_no = Zyuni(1, 0) Then
                 ' A gap to the top-ranked runner lowers the chance by 0.5/18 per point. A runner 9
                 ' points behind gets 0.25, and one 18 or more behind gets 0.
@@ -596,7 +596,7 @@ err_syori:
             On Error GoTo err_syori
         End If
 
-        For U_no = 1 To 16
+        For U_no = 1 To 18
             If Not U_name(U_no) = "" And Not U_no = Zyuni(1, 0) And Not U_no = Zyuni(2, 0) Then
                 ' Same scale, measured from the second-ranked runner.
                 renRitu(U_no) = 0.5 - (anaSisuu(Zyuni(2, 0)) - anaSisuu(U_no)) / 18 * 0.5

@@ -83,7 +83,9 @@ Module Module12
                     ' "00.0", so 57 shows as "57.0".
                     strTyoku = U_zyo(U_no, retu) & " " & Format(U_date(U_no, retu), "MM/dd") & " " & tekiyou(0) & " " & tekiyou(3) & U_kyori(U_no, retu) & vbCrLf & Left(U_rname(U_no, retu), 10) & vbCrLf & U_cyaku(U_no, retu) & "/" & U_tousuu(U_no, retu) & " " & U_ninki(U_no, retu) & "人" & " " & U_kisyu(U_no, retu) & " " & Format(U_hutan(U_no, retu), "00.0") & vbCrLf & tekiyou(1) & "(" & U_cyakusa(U_no, retu) & ")  " & tekiyou(2)
                     tmpGraph.DrawString(strTyoku, tmpFont, Brushes.Black, 1, 1)
+                    tmpGraph.Dispose() : tmpFont.Dispose()
 
+                    If Picture6.Image IsNot Nothing Then Picture6.Image.Dispose()
                     Picture6.Image = tmpBitmap
                     Exit For
                 Else

@@ -404,7 +404,7 @@ journalError:
                     tempCyaku(tarNo, 5) = tempCyaku(tarNo, 5) + tempCyaku(tarNo, cyakuNo)
                 Next
 
-                ' With no counted finishes, both rate cells are left untouched instead of dividing
+                ' With no counted finishes, both rate cells are left blank instead of dividing
                 ' by zero.
                 If tempCyaku(tarNo, 5) > 0 Then
                     'Single
@@ -413,6 +413,9 @@ journalError:
 
                     .gridBunseki.Item(13, tarNo - 1).Value = _
                     Format((tempCyaku(tarNo, 1) + tempCyaku(tarNo, 2) + tempCyaku(tarNo, 3)) / tempCyaku(tarNo, 5), "#0%")
+                Else
+                    .gridBunseki.Item(12, tarNo - 1).Value = ""
+                    .gridBunseki.Item(13, tarNo - 1).Value = ""
                 End If
             Next
         End With

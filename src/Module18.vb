@@ -47,7 +47,7 @@ Module Module18
         strSQL = strSQL & "ORDER BY Year , MonthDay;"
         cts02.Open(strSQL, dbCon01, CursorTypeEnum.adOpenKeyset, LockTypeEnum.adLockOptimistic)
         Dim ix As Integer
-        If cts02.RecordCount > 1 Then
+        If cts02.RecordCount > 0 Then
             ix = 1
             While cts02.EOF = False
                 ' MonthDay is "MMdd". For example, Year "2019" and MonthDay "0525" become
@@ -136,8 +136,9 @@ Module Module18
         Dim strWk1(), strJyo, strFile, tempZyo02 As String
         Dim strJyo02(5) As String
         Dim Ryy As Integer
+        ' A day with no meeting gets an empty list, so no venue is patrolled.
+        ReDim strWk1(cts04.RecordCount)
         If cts04.RecordCount > 0 Then
-            ReDim strWk1(cts04.RecordCount)
             While cts04.EOF = False
                 iz = iz + 1
                 strWk1(iz) = F_convertJraCodeToName(cts04.Fields("JyoCD").Value)
@@ -156,6 +157,7 @@ Module Module18
             For ix02 = 1 To 12
                 zyunkaiTousuu(ix02) = 0
             Next ix02
+            Ryy = 0
             If strWk1(ix) = "名古屋" Then
                 tempZyo02 = "名古"
             Else
@@ -187,7 +189,7 @@ Module Module18
                     If R_tousuu > 9 Then
                         drawAllGraph02(tarDirectori & "\PDF\出力\graph" & Format(ix02, "00") & "-2.jpg", 2)
                     End If
-                    ' After the loop, Ryy holds the highest race number that was read.
+                    ' After the loop, Ryy holds the highest race number of this venue that was read.
                     Ryy = ix02
                     ' zyunkaiTousuu keeps the runner count per race number. Races not read stay 0
                     ' from the reset above.
@@ -327,7 +329,7 @@ Module Module18
         Dim ix As Integer
         Dim strSQL, outYN As String
         Dim i02 As Integer
-        For ix = 1 To 16
+        For ix = 1 To 18
             If U_name(ix) <> "" Then
                 If anaSisuu(ix) = 0 Then
                     outYN = "out"
@@ -404,7 +406,7 @@ Module Module18
 
 
         Dim ix, ix02, fc As Long
-        Dim strWk(16), strWk02(16) As String
+        Dim strWk(18), strWk02(18) As String
         Dim sw01 As System.IO.StreamWriter
         Dim strSuisyo As String
 
@@ -427,7 +429,7 @@ Module Module18
         strWk(0) = strWk(0) & R_info & " " & R_name & "</B></CAPTION><TBODY>"
         ' The link points to the file name of the next race number at the same venue and date.
         strWk(0) = Replace(strWk(0), "***.html", "J" & F_convertZyoJRA(R_zyo) & "-" & Format(R_date, "MMdd") & "-" & Format(R_no + 1, "00") & "R.html")
-        For ix = 1 To 16
+        For ix = 1 To 18
             strWk(ix) = ""
             If U_name(ix) <> "" Then
                 strWk(ix) = strMotto
@@ -479,14 +481,14 @@ Module Module18
         Next ix
 
         ' Slot 0 is the header. Horses with no name contribute an empty string.
-        For ix = 0 To 16
+        For ix = 0 To 18
 
             strSuisyo = strSuisyo & strWk(ix)
         Next
 
         strSuisyo = strSuisyo & "</TBODY></TABLE></DIV>"
         ' The note is added once if any listed horse has a zero predicted rating.
-        For ix = 1 To 16
+        For ix = 1 To 18
             If U_name(ix) <> "" Then
                 If anaSisuu(ix) = 0 Then
                     strSuisyo = strSuisyo & "<P>（注意）未出走（15ヶ月以内）の馬がいます、予想印は参考です</P>"
@@ -608,8 +610,8 @@ Module Module18
 
         strWk03 = strWk03 & "<P><A href='http://rating-board.example/'>統一レーティングhttp://rating-board.example/</A></P>"
         strWk03 = strWk03 & "</BODY></HTML>"
-        ' Removes the trailing "・". With no rows, the length here is -1 and Left raises an error.
-        strDigital = Left(strDigital, Len(strDigital) - 1)
+        ' Removes the trailing "・". With no rows there is nothing to remove.
+        If strDigital <> "" Then strDigital = Left(strDigital, Len(strDigital) - 1)
 
         ' Only the PDF-link variant is written. Its links use the yyMMdd file names that sit in
         ' the same dated folder.

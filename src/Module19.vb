@@ -42,6 +42,7 @@ Module Module19
         If realPage.ShowDialog() = DialogResult.OK Then
             pd.Print()
         End If
+        realPage.Dispose() : pd.Dispose()
 
     End Sub
     Private Sub pd_PrintPage(ByVal sender As Object, ByVal e As Drawing.Printing.PrintPageEventArgs)
@@ -57,10 +58,10 @@ Module Module19
         Dim targetImageX As Integer
         Dim targetImageY As Integer
 
-        ' The charts form four columns by four rows, so a margin area 1000 wide gives cells 250
-        ' wide.
+        ' The charts form four columns by four rows (five rows for more than 16 runners), so a
+        ' margin area 1000 wide gives cells 250 wide.
         targetImageX = CInt(e.MarginBounds.Width / 4)
-        targetImageY = CInt(e.MarginBounds.Height / 4)
+        targetImageY = CInt(e.MarginBounds.Height / IIf(R_tousuu > 16, 5, 4))
 
 
         Dim writeText As String
@@ -83,7 +84,7 @@ Module Module19
             drawGraph(j)
 
             ' xWidth is a drop of 10 hundredths of an inch below the header. Runner 6 lands in
-            ' column 2, row 2. Runners past 16 match no case and reuse the previous position.
+            ' column 2, row 2, and runner 17 in column 1, row 5.
             Select Case j
                 Case 1, 2, 3, 4
                     xwidth2 = e.MarginBounds.Left + targetImageX * (j - 1)
@@ -97,6 +98,9 @@ Module Module19
                 Case 13, 14, 15, 16
                     xwidth2 = e.MarginBounds.Left + targetImageX * (j - 13)
                     yheight2 = e.MarginBounds.Top + targetImageY * 3 + xWidth
+                Case 17, 18
+                    xwidth2 = e.MarginBounds.Left + targetImageX * (j - 17)
+                    yheight2 = e.MarginBounds.Top + targetImageY * 4 + xWidth
             End Select
 
             objImage = frm00Main.Picture1.Image
@@ -107,6 +111,7 @@ Module Module19
 
         ' Everything is printed on one page.
         e.HasMorePages = False
+        PrintFont1.Dispose()
 
     End Sub
 

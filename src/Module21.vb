@@ -175,7 +175,9 @@ errShori:
         For q1 = 1 To R_tousuu
             frm00Main.gridTaisen.Item(0, q1 - 1).Value = U_waku(q1, 0)
             frm00Main.gridTaisen.Item(0, q1 - 1).Style.Alignment = DataGridViewContentAlignment.MiddleCenter
-            ' Frame 1 keeps the default colors.
+            ' Frame 1 keeps the default colors; the colors of the grid's last race are cleared first.
+            frm00Main.gridTaisen.Item(0, q1 - 1).Style.BackColor = System.Drawing.Color.Empty
+            frm00Main.gridTaisen.Item(0, q1 - 1).Style.ForeColor = System.Drawing.Color.Empty
             Select Case U_waku(q1, 0)
                 Case 1
                 Case 2
@@ -207,11 +209,13 @@ errShori:
 
             frm00Main.gridTaisen.Item(5, q1 - 1).Value = anaTaisen(q1, 0, 1)
 
-            ' With no bouts the rate cell is skipped, which avoids dividing by zero. 3 wins and 1
+            ' With no bouts the rate cell is left blank, which avoids dividing by zero. 3 wins and 1
             ' loss give 0.75, shown as "75%".
             If anaTaisen(q1, 0, 0) + anaTaisen(q1, 0, 1) > 0 Then
                 Dim rate As Single = anaTaisen(q1, 0, 0) / (anaTaisen(q1, 0, 0) + anaTaisen(q1, 0, 1))
                 frm00Main.gridTaisen.Item(6, q1 - 1).Value = Format(rate, "#0%")
+            Else
+                frm00Main.gridTaisen.Item(6, q1 - 1).Value = ""
             End If
 
         Next q1

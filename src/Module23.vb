@@ -82,6 +82,7 @@ Module Module23
 
             Dim gFont As New Font("MS UI Gothic", 14)
             g.DrawString(strInfo(i), gFont, Brushes.Black, 0, 0)
+            gFont.Dispose()
 
             For i2 As Integer = 1 To intRtousuu(i)
                 Select Case i2
@@ -111,6 +112,7 @@ Module Module23
 
             Dim gFont As New Font("MS UI Gothic", 14)
             g.DrawString(strInfo(i), gFont, Brushes.Black, 0, 0)
+            gFont.Dispose()
 
             For i2 As Integer = 1 To intRtousuu(i)
                 Select Case i2
@@ -131,6 +133,7 @@ Module Module23
                 g.DrawImage(Image.FromFile(Replace(strJarFolder & strKaiZyo(i) & Format(intRno(i), "00") & Format(i2, "00") & ".bmp", "\", "/")), xC, yC, widthPic, heightPic)
             Next
         End If
+        g.Dispose()
         ''Bitmapをピクチャボックスに表示する
         frm00Main.PictureGraphAll.Image = bmp
 
@@ -156,6 +159,8 @@ Module Module23
 
     Private Sub readKaisai()
         Dim i As Integer
+        ' Emptied first, so that no line of an earlier, longer 00.csv is left behind.
+        ReDim strKaiZyo(50), intRno(50), intRtousuu(50), strInfo(50)
         Dim s1 As New System.IO.StreamReader(strJarFolder & "00.csv", System.Text.Encoding.GetEncoding("shift_jis"))
 
         Dim buf As String

@@ -129,6 +129,8 @@ Module Module24
     ''' </summary>
     Private Sub readKaisai()
         Dim i As Integer
+        ' Emptied first, so that no line of an earlier, longer 00.csv is left behind.
+        ReDim strKaiZyo(50), intRno(50), intRtousuu(50), strInfo(50)
         Dim s1 As New System.IO.StreamReader(strJarFolder & "00.csv", System.Text.Encoding.GetEncoding("shift_jis"))
         Dim buf As String
         buf = s1.ReadLine

@@ -40,7 +40,7 @@ Module Module25
         frm04DataLab.Refresh()
 
         '未登録出走予定（RACE・KISOI）読込
-        Call modLoadRCOV()
+        If Not modLoadRCOV() Then Exit Sub
         ' The import has to finish before modKaisaiRead runs, because the schedule is built from
         ' the RACE table rows in JraVanDB.mdb rather than from the download itself.
         frm04DataLab.Label1.Text = "開催情報の読込中・・・（2/2）"
@@ -109,6 +109,8 @@ Module Module25
                     rs0.MoveNext()
                 Next
             Else
+                rs0.Close()
+                dbCon01.Close()
                 Return
             End If
             rs0.Close()
@@ -198,11 +200,11 @@ Module Module25
     '　出力：
     '　備考：（2）JVリードメイン
     '***************************************************************************
-    Private Sub modLoadRCOV()
+    Private Function modLoadRCOV() As Boolean
         '---------------------------------------------------------------------------
         '　機能：直前データの取得
         '　引数：
-        '　戻値：
+        '　戻値：失敗時False
         '　備考：データラボ対応フォームから呼び出し
         '---------------------------------------------------------------------------
         '   JVOpen()に指定する各種パラメータ
@@ -313,13 +315,15 @@ Module Module25
                     End Select
                 Loop While RtnLong <> 0   'メイン処理
             End If
-            ' This also runs after the loop ends on -201, -203 or -503, so the key is stored in
-            ' those cases too.
-            objIni.SetIniString("SpAnalyzer", "DataLab", saveDataKey)
+            ' The key is stored only when every record was read (0), not when the loop ended on
+            ' -201, -203 or -503, so the next load reads those files again.
+            If RtnLong = 0 Then objIni.SetIniString("SpAnalyzer", "DataLab", saveDataKey)
 
-        Catch
-            ' An exception leaves here and skips the JVClose at the end of the method.
-            Exit Sub    '失敗時終了
+        Catch ex As Exception
+            ' A failure is shown, JV-Link is closed, and the caller builds no schedule from it.
+            MsgBox("DataLab.から読込めません。" & ex.Message)
+            frm04DataLab.AxJVLink1.JVClose()
+            Exit Function    '失敗時終了
         End Try
 
         'JV-LINK終了
@@ -328,7 +332,8 @@ Module Module25
         If RtnLong <> 0 Then
             MsgBox("JVClseエラー" & "：" & CStr(RtnLong))
         End If
-    End Sub
+        modLoadRCOV = True
+    End Function
     '--------------------------------------------------------------------------------
     '　機能：レース情報を取得する。（RACE）
     '　引数：

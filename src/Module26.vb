@@ -344,8 +344,8 @@ Module Module26
                         datWork = adoD.Fields("Year").Value & "/" & Mid(adoD.Fields("MonthDay").Value, 1, 2) & "/" & Mid(adoD.Fields("MonthDay").Value, 3, 2)
 
                         ' Only runs strictly before this race's date are kept, so this race's own
-                        ' row and any later ones are excluded.
-                        If R_date > datWork Then '出走情報なのか
+                        ' row and any later ones are excluded, and no more than lngMaxRireki runs.
+                        If R_date > datWork And iiii < lngMaxRireki Then '出走情報なのか
                             If adoD.Fields("DataKubun").Value = "7" Or adoD.Fields("DataKubun").Value = "A" Or adoD.Fields("DataKubun").Value = "B" Then '情報が確定なのか
 
                                 iiii = iiii + 1
@@ -470,10 +470,10 @@ Module Module26
                                 U_siba(i, j) = 0
                         End Select
 
-                        ' strJyouken is not reset here, so when all five condition codes are 0 it
-                        ' keeps the value from the race read before.
+                        ' strJyouken is reset here, so when all five condition codes are 0 the
+                        ' name gets no condition text.
                         strNameRy = Trim(adoD.Fields("Ryakusyo6").Value)
-
+                        strJyouken = ""
 
                         For k = 1 To 5
                             If adoD.Fields("JyokenCD" & k).Value <> 0 Then
@@ -755,8 +755,8 @@ Module Module26
 
                     datWork = oleDv.Item(j)("Year") & "/" & Mid(oleDv.Item(j)("MonthDay"), 1, 2) & "/" & Mid(oleDv.Item(j)("MonthDay"), 3, 2)
 
-                    ' As in funSyutuRead, only runs strictly before this race are kept.
-                    If R_date > datWork Then '出走情報なのか
+                    ' As in funSyutuRead, only runs strictly before this race are kept, up to lngMaxRireki.
+                    If R_date > datWork And iiii < lngMaxRireki Then '出走情報なのか
                         If oleDv.Item(j)("DataKubun") = "7" Or oleDv.Item(j)("DataKubun") = "A" Or oleDv.Item(j)("DataKubun") = "B" Then '情報が確定なのか
 
                             iiii = iiii + 1
@@ -861,7 +861,7 @@ Module Module26
                         End Select
 
                         strNameRy = Trim(oleDv.Item(0)("Ryakusyo6"))
-
+                        strJyouken = ""
 
                         For k = 1 To 5
                             If oleDv.Item(0)("JyokenCD" & k) <> 0 Then

@@ -208,7 +208,7 @@ Module Module28
 				dbRs02.Open(strSQL, dbCon02, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
 				' A race gets an R_time only when it has at least as many runner rows as starters
 				' and the first row has a finishing order.
-				If dbRs02.RecordCount >= dbRs.Fields("R_tousuu").Value And IsDBNull(dbRs02.Fields("NyusenJyuni").Value) = False Then
+				If dbRs02.RecordCount >= dbRs.Fields("R_tousuu").Value AndAlso IsDBNull(dbRs02.Fields("NyusenJyuni").Value) = False Then
 					Dim dblSum As Single
 					Dim lngCt02 As Integer
 					Dim rtime As String
@@ -276,7 +276,7 @@ Module Module28
 					strSQL = strSQL & " AND A_siba = " & .Fields("R_siba").Value
 					
 					dbRs02.Open(strSQL, dbCon02, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
-					If dbRs02.RecordCount > 0 And IsDBNull(dbRs02.Fields("A_time").Value) = False Then
+					If dbRs02.RecordCount > 0 AndAlso IsDBNull(dbRs02.Fields("A_time").Value) = False Then
 						' A time slower than the class average gives a positive value: 94.5
 						' against 93.8 gives 0.7. Races with no matching average keep whatever
 						' R_sisuu they already had.
@@ -315,9 +315,8 @@ Module Module28
 					frm02Kanri.Refresh()
 				End If
 				
-				' Only month and day are compared, so for any target year only meeting days before
-				' today's month-day get rows.
-				If lngDate < CInt(Format(Today, "MMdd")) Then
+				' Year and month-day are compared, so every meeting day before today gets rows.
+				If CLng(dbRs.Fields("Year").Value & Format(lngDate, "0000")) < CLng(Format(Today, "yyyyMMdd")) Then
 					strSQL = "SELECT * FROM T_sisuu"
 					strSQL = strSQL & " WHERE S_date = #" & dbRs.Fields("Year").Value & "/" & Mid(dbRs.Fields("MonthDay").Value, 1, 2) & "/" & Mid(dbRs.Fields("MonthDay").Value, 3, 2) & "#"
 					strSQL = strSQL & " AND S_zyo = '" & dbRs.Fields("JyoCD").Value & "'"

@@ -38,7 +38,8 @@ Module Module29
 
         Call Rs01.Close()
 
-        Call WriteKaisaiGrid(Year, MonthDay)
+        ' With no meeting on or before today no day is shown.
+        If Year <> "" Then Call WriteKaisaiGrid(Year, MonthDay)
 
         Call dbCon01.Close()
 
@@ -75,7 +76,8 @@ Module Module29
 		
 		Call Rs01.Close()
 		
-		Call WriteKaisaiGrid(Year, MonthDay)
+		' With no earlier meeting the shown day stays.
+		If Year <> "" Then Call WriteKaisaiGrid(Year, MonthDay)
 		
 		Call dbCon01.Close()
 	End Sub
@@ -109,10 +111,12 @@ Module Module29
 		Loop 
 		
 		' The rows are sorted newest first, so stepping back one row moves to the next later
-		' meeting.
+		' meeting. With none later the shown day stays.
 		Call Rs01.MovePrevious()
-		Year = Rs01.Fields("Year").Value
-		MonthDay = Rs01.Fields("MonthDay").Value
+		If Rs01.BOF = False Then
+			Year = Rs01.Fields("Year").Value
+			MonthDay = Rs01.Fields("MonthDay").Value
+		End If
 		
 		Call Rs01.Close()
 		
@@ -186,7 +190,7 @@ Module Module29
 					endColumn = 1
 				End If
 				
-				For i = 0 To 9
+				For i = 0 To 10
 					If strTitle(i) <> "" Then
 						endRow = endRow + 1
 						.Item(0, endRow - 1).Value = F_convertJraCodeToName(strTitle(i))

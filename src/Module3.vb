@@ -81,6 +81,7 @@ Module Module3
             End Select
             g.DrawImage(frm00Main.Picture1.Image, xC, yC, widthPic, heightPic)
         Next
+        g.Dispose() : gFont.Dispose()
 
         'Bitmapをピクチャボックスに表示する
         frm00Main.PictureGraphAll.Image = bmp
@@ -108,8 +109,8 @@ Module Module3
 
 
     ''' <summary>
-    ''' This uses the same layout on a 3000 x 2100 bitmap with a 4x4 grid for up to 16 horses. The
-    ''' image stays in PictureGraphAll and is not written to a file here.
+    ''' This uses the same layout on a 3000 x 2100 bitmap with a 4x4 grid for up to 16 horses, and a
+    ''' fifth row for horses 17 and 18. The image stays in PictureGraphAll and is not written to a file here.
     ''' </summary>
     Public Sub drawAllGraph()
         Dim gFont As Font
@@ -139,8 +140,8 @@ Module Module3
         'この後はこのサイズを参照して位置を修正してゆく
         widthPic = frm00Main.PictureGraphAll.Width / 4
         ' 3000/4 gives 750, and (2100-30)/4 = 517.5, which Integer conversion rounds to the even
-        ' value 518.
-        heightPic = (frm00Main.PictureGraphAll.Height - heightTitle) / 4
+        ' value 518. More than 16 horses need five rows.
+        heightPic = (frm00Main.PictureGraphAll.Height - heightTitle) / IIf(R_tousuu > 16, 5, 4)
 
 
         gFont = New Font("MS UI Gothic", 14)
@@ -168,9 +169,13 @@ Module Module3
                 Case 13, 14, 15, 16
                     xC = widthPic * (i1 - 13)
                     yC = heightPic * 3 + heightTitle
+                Case 17, 18
+                    xC = widthPic * (i1 - 17)
+                    yC = heightPic * 4 + heightTitle
             End Select
             g.DrawImage(frm00Main.Picture1.Image, xC, yC, widthPic, heightPic)
         Next
+        g.Dispose() : gFont.Dispose()
 
         ''Bitmapをピクチャボックスに表示する
         frm00Main.PictureGraphAll.Image = bmp

@@ -353,6 +353,8 @@ Module Module33
         '----------------------------------------------------------
 
         '勝ちユニーク予想システムの馬番を返す
+        ' Emptied first, so that a mark no runner of this race holds names no horse of an earlier race.
+        ReDim UnoRank(5)
         For K = 1 To R_tousuu
             Select Case sirusi(K)
                 Case "◎"
@@ -615,6 +617,8 @@ Module Module33
         '----------------------------------------------------------
 
         '勝ちユニーク予想システムの馬番を返す
+        ' Emptied first, so that a mark no runner of this race holds names no horse of an earlier race.
+        ReDim UnoRank(5)
         For K = 1 To R_tousuu
             Select Case sirusi(K)
                 Case "◎"

@@ -164,7 +164,9 @@ Module Module34
         rs01.Open(cmd01, , ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
 
 
-        ' Only the first matching row is read, and its factor is held within 0.9 to 1.1.
+        ' Only the first matching row is read, and its factor is held within 0.9 to 1.1. With no
+        ' row the factor is 0.
+        WakuKakeritu(tarNo) = 0
         If rs01.RecordCount > 0 Then
             WakuKakeritu(tarNo) = rs01.Fields("W_kakeritu").Value
             If WakuKakeritu(tarNo) > 1.1 Then
@@ -235,7 +237,7 @@ Module Module34
                     Math.Round(U_kyori(tarNo, i) / 100) >= Math.Round(R_kyori / 100) - 2 And _
                     Math.Round(U_kyori(tarNo, i) / 100) <= Math.Round(R_kyori / 100) + 2 Then
 
-                    If U_sisuu02(tarNo, i) > spMax02Max Then
+                    If U_sisuu02(tarNo, i) * 0.95 > spMax02Max Then
                         spMax02Max = U_sisuu02(tarNo, i) * 0.95
                     End If
                 End If
@@ -253,7 +255,7 @@ Module Module34
                         Math.Round(U_kyori(tarNo, i) / 100) >= Math.Round(R_kyori / 100) - 4 And _
                         Math.Round(U_kyori(tarNo, i) / 100) <= Math.Round(R_kyori / 100) + 4 Then
 
-                        If U_sisuu02(tarNo, i) > spMax02Max Then
+                        If U_sisuu02(tarNo, i) * 0.9 > spMax02Max Then
                             spMax02Max = U_sisuu02(tarNo, i) * 0.9
                         End If
                     End If
@@ -761,7 +763,7 @@ defErr:
         Next
 
         'ループ馬
-        For U_no = 1 To 16
+        For U_no = 1 To 18
             If U_name(U_no) <> "" And anaSisuu(U_no) <> 0 Then
                 ' Each horse is inserted into a top-7 list held in Zyuni(1..7), and lower entries
                 ' shift down one place. The strict > keeps an earlier horse ahead on equal scores.

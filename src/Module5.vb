@@ -87,7 +87,7 @@ Module Module5
         On Error GoTo 0
         Exit Function
 err_:
-        ADO_dbOpen = True
+        ADO_dbOpen = False
         MsgBox("dataファイルが開けません")
 
     End Function

@@ -166,12 +166,13 @@ Module Module6
         If FunWebReadHtml("http://www.version-info.example/versionjra.html", 3, "UTF-8") = True Then
 
             Dim tmp As String = strHtml
-            Dim tmpVer As Integer
-            Dim toolVer As Integer
+            Dim tmpVer As Version
+            Dim toolVer As Version
 
-            tmp = Replace(tmp, ".", "")
-            tmpVer = CInt(Replace(tmp, ".", ""))
-            toolVer = CInt(Replace((Mid(My.Application.Info.Version.ToString, 1, 5)), ".", "")) 'ver1.3.6 My.Application.Info.Version.ToString
+            ' Compared part by part, so that 1.3.10 is newer than 1.3.9.
+            tmp = Trim(tmp)
+            tmpVer = New Version(tmp)
+            toolVer = New Version(My.Application.Info.Version.ToString(3)) 'ver1.3.6 My.Application.Info.Version.ToString
 
             If tmpVer > toolVer Then
                 frm00Main.ToolStripStatusLabel2.Text = "  :新しいバージョンがあります。バージョンアップをお願いします。"
@@ -202,9 +203,10 @@ Module Module6
         Dim wc As New System.Net.WebClient()
 
         Try
-            wc.DownloadFile("http://download.example/nar/JraGoldVersionUp.exe", F_appPath() & "\JraGoldVersionUp.exe")
+            wc.DownloadFile("https://download.example/nar/JraGoldVersionUp.exe", F_appPath() & "\JraGoldVersionUp.exe")
             wc.Dispose()
         Catch ex As System.Exception
+            wc.Dispose()
             MsgBox("ダウンロードに失敗しました。")
             Exit Sub
         End Try

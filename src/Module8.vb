@@ -84,7 +84,7 @@ Error_hurd:
 
         ' The scan stops at the first row without the link, so history rows must be contiguous.
         ' Row i is stored in history slot i + 1.
-        For i = 0 To 400
+        For i = 0 To lngMaxRireki - 1
             '主キーのタイトル行を検出
             main_hole = InStr(1, strMotoTxt(title_h + i, 0), main_label)
 

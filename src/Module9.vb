@@ -26,6 +26,7 @@ Module Module9
 
         Dim i As Integer
         Dim gyo As Integer
+        Dim sk As Integer
         Dim C_kol As Single
         Dim ZAWETU As Pen
         Dim buff As String
@@ -42,12 +43,12 @@ Module Module9
 
         H_haba = (frm00Main.Picture3.Width * 0.7 - yoko) / 16
 
-        ' Up to 16 runners fit in the base height of 2110. Each extra runner adds one row height,
-        ' so 18 runners give 2110 + 2 × 129.375 = 2368.75.
+        ' Up to 16 runners fit in the base height of 2150. Each extra runner adds one row height,
+        ' so 18 runners give 2150 + 2 × 129.375 = 2408.75.
         If R_tousuu < 17 Then
-            frm00Main.Picture3.Height = frm00Main.Picture3.Width * 0.7 + 10
+            frm00Main.Picture3.Height = frm00Main.Picture3.Width * 0.7 + 50
         Else
-            frm00Main.Picture3.Height = frm00Main.Picture3.Width * 0.7 + 10 + (R_tousuu - 16) * H_haba
+            frm00Main.Picture3.Height = frm00Main.Picture3.Width * 0.7 + 50 + (R_tousuu - 16) * H_haba
         End If
 
         bmpObj = New Bitmap(frm00Main.Picture3.Width, frm00Main.Picture3.Height)
@@ -105,7 +106,7 @@ Module Module9
             ' The border is drawn for every gate value. Values outside 1–8 get no fill but still
             ' get the border and the number.
             GR.DrawRectangle(ZAWETU, moji, tate, 30, H_haba)
-            GR.DrawString(U_waku(i, 0), f_Ichimoji, Brushes.Black, moji + 1, tate + H_haba / 2 - 10)
+            If U_waku(i, 0) < 1 Or U_waku(i, 0) > 8 Then GR.DrawString(U_waku(i, 0), f_Ichimoji, Brushes.Black, moji + 1, tate + H_haba / 2 - 10)
 
             moji = moji + 30
             GR.DrawRectangle(ZAWETU, moji, tate, 60, H_haba)
@@ -137,39 +138,44 @@ Module Module9
 
             moji = moji + 130
 
-            ' Entries 1 to 5 are taken by index, with no date check against R_date.
+            ' Entries dated on or after R_date are passed over, as the grid passes them over: cell gyo
+            ' shows entry gyo + sk.
+            sk = 0
+            Do While sk < lngMaxRireki - 5 AndAlso U_date(i, sk + 1) >= R_date
+                sk = sk + 1
+            Loop
             For gyo = 1 To 5
 
                 ' The shading marks figures above baseSisuu, as the note under the grid explains.
                 ' A zero figure means no race and is never shaded.
-                If U_sisuu(i, gyo) <> 0 And U_sisuu(i, gyo) > baseSisuu Then
+                If U_sisuu(i, gyo + sk) <> 0 And U_sisuu(i, gyo + sk) > baseSisuu Then
                     GR.FillRectangle(Brushes.Cornsilk, moji + C_kol * (gyo - 1), tate, C_kol, H_haba)
                 End If
 
-                If U_sisuu(i, gyo) <> 0 Then
-                    buff = Format(U_sisuu(i, gyo), "##0") & vbCrLf & vbCrLf & "上り" & vbCrLf & Format(U_sisuu3f(i, gyo), "##0")
+                If U_sisuu(i, gyo + sk) <> 0 Then
+                    buff = Format(U_sisuu(i, gyo + sk), "##0") & vbCrLf & vbCrLf & "上り" & vbCrLf & Format(U_sisuu3f(i, gyo + sk), "##0")
                 Else
                     buff = ""
                 End If
 
                 GR.DrawString(buff, f_Ichimoji, Brushes.Black, moji + 1 + C_kol * (gyo - 1), tate + 1)
 
-                If U_time(i, gyo) = 0 Then
+                If U_time(i, gyo + sk) = 0 Then
                     mzs(1) = "-"
                 Else
-                    mzs(1) = F_time(U_time(i, gyo))
+                    mzs(1) = F_time(U_time(i, gyo + sk))
                 End If
 
                 ' Passing positions are chained only while they stay positive. The first zero ends
                 ' the chain, so 3,4,0,5 gives "3-4".
-                If U_tuka(i, 1, gyo) > 0 Then
-                    mzs(2) = CStr(U_tuka(i, 1, gyo))
-                    If U_tuka(i, 2, gyo) > 0 Then
-                        mzs(2) = mzs(2) & "-" & CStr(U_tuka(i, 2, gyo))
-                        If U_tuka(i, 3, gyo) > 0 Then
-                            mzs(2) = mzs(2) & "-" & CStr(U_tuka(i, 3, gyo))
-                            If U_tuka(i, 4, gyo) > 0 Then
-                                mzs(2) = mzs(2) & "-" & CStr(U_tuka(i, 4, gyo))
+                If U_tuka(i, 1, gyo + sk) > 0 Then
+                    mzs(2) = CStr(U_tuka(i, 1, gyo + sk))
+                    If U_tuka(i, 2, gyo + sk) > 0 Then
+                        mzs(2) = mzs(2) & "-" & CStr(U_tuka(i, 2, gyo + sk))
+                        If U_tuka(i, 3, gyo + sk) > 0 Then
+                            mzs(2) = mzs(2) & "-" & CStr(U_tuka(i, 3, gyo + sk))
+                            If U_tuka(i, 4, gyo + sk) > 0 Then
+                                mzs(2) = mzs(2) & "-" & CStr(U_tuka(i, 4, gyo + sk))
                             End If
                         End If
                     End If
@@ -177,17 +183,19 @@ Module Module9
                     mzs(2) = ""
                 End If
 
-                If U_siba(i, gyo) = 1 Then
+                If U_siba(i, gyo + sk) = 1 Then
                     mzs(3) = "芝"
                 Else
                     mzs(3) = "D"
                 End If
-                If U_zyo(i, gyo) <> "" Then
-                    buff = U_zyo(i, gyo) & " " & Format(U_date(i, gyo), "MM/dd") & " " & mzs(0) & " " & _
-                            mzs(3) & U_kyori(i, gyo) & vbCrLf & Left(U_rname(i, gyo), 10) & vbCrLf & _
-                            U_cyaku(i, gyo) & "/" & U_tousuu(i, gyo) & " " & U_ninki(i, gyo) & "人 " & _
-                             Mid(U_kisyu(i, gyo), 1, 3) & " " & Format(U_hutan(i, gyo), "00.0") & vbCrLf & _
-                             mzs(1) & "(" & U_cyakusa(i, gyo) & ")  " & mzs(2)
+                ' Going codes 1–4 as in the grid; any other code prints nothing.
+                mzs(0) = Choose(U_baba(i, gyo + sk), "良", "稍", "重", "不")
+                If U_zyo(i, gyo + sk) <> "" Then
+                    buff = U_zyo(i, gyo + sk) & " " & Format(U_date(i, gyo + sk), "MM/dd") & " " & mzs(0) & " " & _
+                            mzs(3) & U_kyori(i, gyo + sk) & vbCrLf & Left(U_rname(i, gyo + sk), 10) & vbCrLf & _
+                            U_cyaku(i, gyo + sk) & "/" & U_tousuu(i, gyo + sk) & " " & U_ninki(i, gyo + sk) & "人 " & _
+                             Mid(U_kisyu(i, gyo + sk), 1, 3) & " " & Format(U_hutan(i, gyo + sk), "00.0") & vbCrLf & _
+                             mzs(1) & "(" & U_cyakusa(i, gyo + sk) & ")  " & mzs(2)
                 Else
                     buff = ""
                 End If
@@ -198,24 +206,25 @@ Module Module9
 
                 ' Two line breaks move this to the third line, where finish/field is already
                 ' printed. A win is overprinted in bold red and a second place in bold green.
-                If U_cyaku(i, gyo) = 1 Then
-                    buff = vbCrLf & vbCrLf & U_cyaku(i, gyo) & "/" & U_tousuu(i, gyo)
+                If U_cyaku(i, gyo + sk) = 1 Then
+                    buff = vbCrLf & vbCrLf & U_cyaku(i, gyo + sk) & "/" & U_tousuu(i, gyo + sk)
                     GR.DrawString(buff, f_Ninimoji, Brushes.Red, moji + 95 + C_kol * (gyo - 1), tate + 1)
                 End If
 
-                If U_cyaku(i, gyo) = 2 Then
-                    buff = vbCrLf & vbCrLf & U_cyaku(i, gyo) & "/" & U_tousuu(i, gyo)
+                If U_cyaku(i, gyo + sk) = 2 Then
+                    buff = vbCrLf & vbCrLf & U_cyaku(i, gyo + sk) & "/" & U_tousuu(i, gyo + sk)
                     GR.DrawString(buff, f_Ninimoji, Brushes.Green, moji + 95 + C_kol * (gyo - 1), tate + 1)
                 End If
 
             Next
 
         Next i
-        ' The note sits 10 px below the last runner row. The bitmap height leaves 10 px of slack
+        ' The note sits 10 px below the last runner row. The bitmap height leaves 50 px of slack
         ' for it.
         tate = H_haba * R_tousuu + yoko + 10
         buff = "※出走履歴の塗りつぶしは連対目安指数を上回っている。"
         GR.DrawString(buff, f_Ichimoji, Brushes.Black, 10, tate + 1)
+        GR.Dispose() : ZAWETU.Dispose() : f_Ichimoji.Dispose() : f_Ninimoji.Dispose()
         frm00Main.Picture3.Image = bmpObj
     End Sub
 
@@ -261,6 +270,9 @@ Module Module9
 
             frm00Main.gridPrintBacyu.Item(0, i - 1).Value = U_waku(i, 0)
             frm00Main.gridPrintBacyu.Item(0, i - 1).Style.Alignment = DataGridViewContentAlignment.MiddleCenter
+            ' The colors of the grid's last race are cleared first; gate 1 keeps the default colors.
+            frm00Main.gridPrintBacyu.Item(0, i - 1).Style.BackColor = Color.Empty
+            frm00Main.gridPrintBacyu.Item(0, i - 1).Style.ForeColor = Color.Empty
 
             Select Case U_waku(i, 0)
                 Case 1

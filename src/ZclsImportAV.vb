@@ -9,12 +9,12 @@ Friend Class ZclsImportAV
         SQL = "SELECT * FROM TORIKESI_JYOGAI"
         mRS = New ADODB.Recordset
         ' Opened once per instance and reused for every insert. Close must be called to release
-        ' it, since the terminate routine does nothing.
+        ' it, since the terminate routine does nothing. An error here is passed on to the caller.
         mRS.Open(SQL, gCon, ADODB.CursorTypeEnum.adOpenForwardOnly, ADODB.LockTypeEnum.adLockPessimistic, -1)
 ExitPoint:
         Exit Sub
 ErrorExit:
-        Resume ExitPoint
+        Err.Raise(Err.Number, Err.Source, Err.Description)
     End Sub
     Public Sub New()
         MyBase.New()
@@ -47,9 +47,9 @@ ErrorExit:
         If Me.InsertDB = False Then
             ' A failed insert, usually because the row already exists, falls back to an update.
             ' Any other insert error also ends up here.
-            Me.UpdateDB(strMakeDate)
+            If Not Me.UpdateDB(strMakeDate) Then Exit Function
         End If
-        ' Stays True even when UpdateDB fails or matches no row, because its result is ignored.
+        ' True once the row is inserted or updated; a failed update returns False.
         Add = True
 ExitPoint:
         Exit Function

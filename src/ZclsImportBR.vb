@@ -2,8 +2,7 @@ Class ZclsImportBR
     Private mBuf As JVLink_Stluct.JV_BR_BREEDER
     Private mRS As ADODB.Recordset
     Private Sub Class_Initialize_Renamed()
-        ' Open errors are ignored, so mRS can be left unopened. Later calls then fail and take
-        ' their own error paths.
+        ' Open errors are passed on to the caller, so no importer is left with mRS unopened.
         On Error GoTo L1
 
         Dim strSQL As String
@@ -15,7 +14,7 @@ L0:
         Exit Sub
 
 L1:
-        Resume L0
+        Err.Raise(Err.Number, Err.Source, Err.Description)
     End Sub
 
     Public Sub New()
@@ -42,10 +41,9 @@ L1:
 
         strDate = mBuf.head.MakeDate.Year & mBuf.head.MakeDate.Month & mBuf.head.MakeDate.Day
 
-        ' A failed insert falls back to an update, and the update's result is not checked, so Add
-        ' returns True once the record has been parsed.
+        ' A failed insert falls back to an update, and a failed update returns False.
         If InsertDB() = False Then
-            UpdateDB(strDate)
+            If Not UpdateDB(strDate) Then Exit Function
         End If
 
         Add = True

@@ -28,13 +28,13 @@ Friend Class ZclsImportCC
 		SQL = "SELECT * FROM COURSE_CHANGE"
 		mRS = New ADODB.Recordset
 		' This recordset stays open for the object's whole life and InsertDB adds rows through it.
-		' An error here is swallowed, so the constructor returns either way.
+		' An error here is passed on to the caller, so no object is built without it.
 		mRS.Open(SQL, gCon, ADODB.CursorTypeEnum.adOpenForwardOnly, ADODB.LockTypeEnum.adLockPessimistic)
 		
 LblExit: 
 		Exit Sub
 LblError: 
-		Resume LblExit
+		Err.Raise(Err.Number, Err.Source, Err.Description)
 	End Sub
 	
 	Public Sub New()
@@ -100,8 +100,8 @@ LblError:
 		'登録
 		If Not InsertDB Then
 			' The update runs whenever InsertDB returns False, whatever caused the insert to fail.
-			' Add still returns True afterwards, because the UpdateDB result is not checked.
-			UpdateDB(strMakeDate)
+			' A failed update returns False.
+			If Not UpdateDB(strMakeDate) Then Exit Function
 		End If
 		
 		Add = True

@@ -14,7 +14,7 @@ Friend Class ZclsImportRA
 ExitPoint:
         Exit Sub
 ErrorExit:
-        Resume ExitPoint
+        Err.Raise(Err.Number, Err.Source, Err.Description)
     End Sub
 
     'レコードをセットして書き込む
@@ -37,7 +37,7 @@ ErrorExit:
 
         'DBに無ければ挿入、有れば更新
         If ZclsDBImport.InsertRow(mRS, cols) = False Then
-            ZclsDBImport.UpdateRow("RACE", cols, mKeys, strMakeDate)
+            If Not ZclsDBImport.UpdateRow("RACE", cols, mKeys, strMakeDate) Then Exit Function
         End If
         Add = True
 ExitPoint:

@@ -14,7 +14,7 @@ Friend Class ZclsImportYS
 ExitPoint:
         Exit Sub
 ErrorExit:
-        Resume ExitPoint
+        Err.Raise(Err.Number, Err.Source, Err.Description)
     End Sub
 
     'レコードをセットして書き込む
@@ -30,7 +30,7 @@ ErrorExit:
 
         'DBに無ければ挿入、有れば更新
         If ZclsDBImport.InsertRow(mRS, cols) = False Then
-            ZclsDBImport.UpdateRow("SCHEDULE", cols, mKeys, strMakeDate)
+            If Not ZclsDBImport.UpdateRow("SCHEDULE", cols, mKeys, strMakeDate) Then Exit Function
         End If
         Add = True
 ExitPoint:

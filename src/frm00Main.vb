@@ -12,6 +12,7 @@ Public Class frm00Main
 
 
             Application.Exit()
+            Exit Sub
         End If
 
         'appファォルダが存在するか否か？
@@ -80,7 +81,8 @@ Public Class frm00Main
 
     Private Sub DataGridView1_CellClick(sender As System.Object, e As System.Windows.Forms.DataGridViewCellEventArgs) Handles DataGridView1.CellClick
 
-
+        ' Row 0 is the heading row; runner k is on row k, as the previous and next buttons count.
+        If DataGridView1.CurrentCell.RowIndex < 1 Then Exit Sub
         nowUno = DataGridView1.CurrentCell.RowIndex
 
         Call drawGraph(nowUno)

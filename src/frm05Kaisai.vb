@@ -6,10 +6,13 @@ Public Class frm05Kaisai
         Dim iRaceNo As Integer
         Dim booRet As Boolean = True
 
-        ' クリックされたセルの列インデックス取得
-        iRaceNo = gridKaisai.CurrentCell.ColumnIndex
+        ' The venue-name column and the header cells name no race: the window stays open.
+        If e.RowIndex < 0 Or e.ColumnIndex < 1 Then Exit Sub
 
-        sPlace = CStr(gridKaisai.Item(0, gridKaisai.CurrentCell.RowIndex).Value)
+        ' クリックされたセルの列インデックス取得
+        iRaceNo = e.ColumnIndex
+
+        sPlace = CStr(gridKaisai.Item(0, e.RowIndex).Value)
 
         sPlace = sPlace.Trim()
         ' Only the first two characters of the trimmed venue text are passed on.

@@ -1,6 +1,6 @@
 ' Stand-in for ADODB (Microsoft ActiveX Data Objects, COM) over the Jet engine: the members the program
 ' calls, handing on to SQLite through JetSql.vb. Keeps the Jet/ADO behaviour the program relies on:
-' exact RecordCount, EOF, Move*, AddNew/Update (a duplicate key raises), CancelUpdate, edits of the
+' exact RecordCount, EOF, BOF, Move*, AddNew/Update (a duplicate key raises), CancelUpdate, edits of the
 ' current row saved by Update or by moving off the row, transactions, Execute and ? parameters.
 Imports System.Runtime.InteropServices
 Imports Mono.Data.Sqlite
@@ -125,6 +125,12 @@ Namespace ADODB
         Public ReadOnly Property EOF As Boolean
             Get
                 Return mPos >= Table.Rows.Count
+            End Get
+        End Property
+
+        Public ReadOnly Property BOF As Boolean
+            Get
+                Return mPos < 0 OrElse Table.Rows.Count = 0
             End Get
         End Property
 

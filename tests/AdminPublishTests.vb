@@ -57,6 +57,18 @@ Public Class AdminPublishTests
         ' the cover, then 東京11R of 00.csv
         Assert.Equal(2, reader.NumberOfPages)
         reader.Close()
+
+        ' a list of two races, then the shipped list of one again: one page a race of the list run
+        Dim list As String = OnDrive("VB/jraSpGraphDataLab/Picture/00.csv")
+        Dim shipped() As Byte = File.ReadAllBytes(list)
+        For Each lines As Integer In {2, 1}
+            File.WriteAllText(list, String.Concat(Enumerable.Repeat("05,11,2,東京11R" & vbCrLf, lines)), Text.Encoding.GetEncoding("shift_jis"))
+            Answering(AddressOf modPdfJra, DialogResult.OK)
+            reader = New PdfReader(OnDrive("VB/NarTipsterGOLD/PDF_JRA/JRA20240526.pdf"))
+            Assert.Equal(1 + lines, reader.NumberOfPages)
+            reader.Close()
+        Next
+        File.WriteAllBytes(list, shipped)
     End Sub
 
     <Fact>
@@ -91,5 +103,11 @@ Public Class AdminPublishTests
         For Each name As String In {"guraph1", "guraph2", "guraph3", "sisuu"}
             Assert.True(File.Exists(OnDrive("VB/NewHP/Twitter/" & name & ".jpg")), name)
         Next
+
+        ' the next race: no runner holds △, so no text names デルタ
+        ShowRace4()
+        sirusi(4) = ""
+        modTwitter()
+        Assert.DoesNotContain("4番デルタ", File.ReadAllText(OnDrive("VB/NewHP/Twitter/out.txt")))
     End Sub
 End Class

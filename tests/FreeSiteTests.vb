@@ -82,15 +82,39 @@ Public Class FreeSiteTests
         f.Label1.Text = "2026/12/13(日)"
         kaisaiWritePre()
         Assert.Equal("2026/12/12(土)", f.Label1.Text)
+        ' no day before the first or after the last: the shown day stays
+        kaisaiWritePre()
+        Assert.Equal("2026/12/12(土)", f.Label1.Text)
+        kaisaiWriteNext()
+        Assert.Equal("2026/12/13(日)", f.Label1.Text)
         kaisaiWriteNext()
         Assert.Equal("2026/12/13(日)", f.Label1.Text)
         Assert.Equal("中山", f.gridKaisai.Item(0, 0).Value)
 
         Dim grid As DataGridView = f.gridKaisai
-        grid.CurrentCell = grid.Item(1, 0)
-        Assert.Empty(Answering(Sub() GetType(DataGridView).GetMethod("OnCellClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(grid, {New DataGridViewCellEventArgs(1, 0)})))
+        Dim click = Sub(column As Integer)
+                        grid.CurrentCell = grid.Item(column, 0)
+                        Assert.Empty(Answering(Sub() GetType(DataGridView).GetMethod("OnCellClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(grid, {New DataGridViewCellEventArgs(column, 0)})))
+                    End Sub
+        ' the venue's name is no race: nothing is read and the window stays
+        R_tousuu = 0
+        click(0)
+        Assert.Equal(0, R_tousuu)
+        Assert.True(f.Visible)
+        click(1)
 
         Assert.Equal(8, R_tousuu)
         Assert.Equal("2026/12/13 Ｊ中山", Format(R_date, "yyyy/MM/dd") & " " & R_zyo)
+
+        ' no meeting on or before today: no day is shown
+        TestApp.AddRow(F_appPath() & "\narbase.dat", "DELETE FROM T_kaisai")
+        kaisaiWriteFirst()
+        Assert.False(WindowsApplication1.My.MyProject.Forms.frm05Kaisai.Visible)
+    End Sub
+
+    <Fact>
+    Public Sub AnEmptyPageIsNoPage()
+        Dim empty As String = Path.GetTempFileName()
+        Assert.False(FunWebReadHtml(New Uri(empty).AbsoluteUri, 0, "euc-jp"))
     End Sub
 End Class

@@ -9,8 +9,9 @@ Public Class GridTests
     Implements IDisposable
 
     ' 3 runners, 東京 芝1600 on 2024/05/26. Runners 1 and 2 met in 東京11R of 2024/04/28; runner 2 did
-    ' not finish (time 0, index 0) a 芝1600 at 中山; runner 3 ran once, on dirt, 98 days before.
-    Friend Shared Function ShowRace() As frm00Main
+    ' not finish (time 0, index 0) a 芝1600 at 中山; runner 3 ran once, on dirt, 98 days before. alter
+    ' changes the race on its fresh app folder before the indexes are computed.
+    Friend Shared Function ShowRace(Optional ByVal alter As Action = Nothing) As frm00Main
         setRedim(18, lngMaxRireki)
         R_tousuu = 3
         R_date = #5/26/2024#
@@ -32,6 +33,7 @@ Public Class GridTests
         ' Errors raise instead of showing a message box.
         booKanri = True
         TestApp.Fresh()
+        If alter IsNot Nothing Then alter()
         Dim f As frm00Main = WindowsApplication1.My.MyProject.Forms.frm00Main
         funCalSpSisuu()
         drawPrintBacyu()
@@ -44,7 +46,7 @@ Public Class GridTests
     End Function
 
     ' One past run: 11R, 芝1600 unless dirt, good going, 16 runners.
-    Private Shared Sub Run(u As Integer, k As Integer, d As Date, zyo As String, dirt As Integer, cyaku As Integer,
+    Friend Shared Sub Run(u As Integer, k As Integer, d As Date, zyo As String, dirt As Integer, cyaku As Integer,
                            time As Single, sisuu As Single)
         U_date(u, k) = d : U_zyo(u, k) = zyo : U_rno(u, k) = 11 : U_siba(u, k) = 1 - dirt : U_kyori(u, k) = 1600
         U_baba(u, k) = 1 : U_cyaku(u, k) = cyaku : U_tousuu(u, k) = 16 : U_time(u, k) = time
@@ -79,6 +81,66 @@ Public Class GridTests
         Assert.Equal(3, nowUno)
         Assert.Equal(Color.LightBlue, f.DataGridView1(3, 3).Style.BackColor)
         Assert.Equal(Color.White, f.DataGridView1(3, 1).Style.BackColor)
+
+        ' the heading row names no runner: the previous button then goes on from runner 3
+        f.DataGridView1.CurrentCell = f.DataGridView1(3, 0)
+        TestApp.Handler(f, "DataGridView1_CellClick", New DataGridViewCellEventArgs(3, 0))
+        TestApp.Handler(f, "ToolStripButton4_Click", EventArgs.Empty)
+        Assert.Equal(2, nowUno)
+    End Sub
+
+    ' A track variant for the runs of a day at 東京, which makes them count in the 指数検証 indexes.
+    Friend Shared Sub TrackVariant(ByVal d As Date, ByVal siba As Integer)
+        TestApp.AddRow(F_appPath() & "\narbase.dat", "INSERT INTO T_sisuu (S_date, S_zyo, S_siba, S_sisuu) VALUES (?, '05', ?, 0.1)", d, siba)
+    End Sub
+
+    <Fact>
+    Public Sub ASecondRaceKeepsNoGateFactorOrRateOfTheFirst()
+        Dim f As frm00Main = ShowRace(Sub() TestApp.AddRow(F_appPath() & "\narbase.dat", "INSERT INTO T_waku (W_zyo, W_kyori, W_sibaD, W_waku, W_kakeritu) VALUES ('Ｊ東京', 1600, 1, 0, 1.05)"))
+        Assert.Equal("105%", f.gridKensyou(5, 1).Value)
+        Assert.Equal("100%", f.gridTaisen(6, 0).Value)
+
+        ' the next race has no gate factor, and runner 2 ran its 東京11R a week before runner 1
+        ShowRace(Sub() U_date(2, 1) = #4/21/2024#)
+        Assert.Equal(Format(0!, "###%"), f.gridKensyou(5, 1).Value)
+        Assert.Equal("", f.gridTaisen(6, 0).Value)
+    End Sub
+
+    <Fact>
+    Public Sub BestOfTheLastFiveRunsIsTheirMaximum()
+        ' Two runs at the race's distance more than 120 days before (runner 3), two at 2000m (runner 2):
+        ' the higher earlier one is the best, scaled by 0.95 and by 0.9 for the wider band.
+        Dim f As frm00Main = ShowRace(Sub()
+                                          Run(3, 2, #12/1/2023#, "Ｊ東京", 0, 1, 95.0F, 80)
+                                          Run(3, 3, #11/1/2023#, "Ｊ東京", 0, 1, 95.0F, 79)
+                                          Run(2, 3, #12/2/2023#, "Ｊ東京", 0, 1, 121.0F, 80)
+                                          Run(2, 4, #11/2/2023#, "Ｊ東京", 0, 1, 121.0F, 79)
+                                          U_kyori(2, 3) = 2000 : U_kyori(2, 4) = 2000
+                                          For Each d As Date In {#12/1/2023#, #11/1/2023#, #12/2/2023#, #11/2/2023#}
+                                              TrackVariant(d, 1)
+                                          Next
+                                      End Sub)
+        ' index02 = 0.7 × index + 0.3 × 3F index = 68 for 80
+        Assert.Equal(Format(68 * 0.95, "###"), f.gridKensyou(9, 3).Value)
+        Assert.Equal(Format(68 * 0.9, "###"), f.gridKensyou(9, 2).Value)
+    End Sub
+
+    <Fact>
+    Public Sub LateSectionIndexTakesOnlyItsOwnRacesDeduction()
+        ' Runner 1 ran a local race with a time, then a JRA race with a 3F time but no finishing time;
+        ' runner 2 ran only that JRA race. Both JRA races get the same 3F index.
+        setRedim(18, lngMaxRireki)
+        R_tousuu = 2
+        Run(1, 1, #4/28/2024#, "大井", 0, 1, 94.0F, 0)
+        Run(1, 2, #4/21/2024#, "Ｊ東京", 0, 1, 0, 0)
+        Run(2, 1, #4/21/2024#, "Ｊ東京", 0, 1, 0, 0)
+        For u As Integer = 1 To 2
+            For k As Integer = 1 To 2
+                U_AveTime(u, k) = 95.0F : U_3f(u, k) = 34.0F : U_hutan(u, k) = 55
+            Next
+        Next
+        GetType(frm00Main).Assembly.GetType("WindowsApplication1.Module10").GetMethod("calSpSisuu", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).Invoke(Nothing, Nothing)
+        Assert.Equal(U_sisuu3f(2, 1), U_sisuu3f(1, 2))
     End Sub
 
     <Fact>

@@ -72,6 +72,30 @@ Public Class JvTests
         ' runner 3 won 2026/11/22 東京 ダ1600 in 1:39.2 (mean 99.5, variant -0.4, 55kg)
         Assert.Equal(1, U_cyaku(3, 1))
         Assert.Equal(68.81!, U_sisuu(3, 1), 2)
+
+        ' runner 2 with more runs than the history holds (one a year since 1601) keeps its newest
+        Dim cn As New OleDb.OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0; Data Source=" & F_appPath() & "\JraVanDB.mdb")
+        cn.Open()
+        For y As Integer = 1601 To 1600 + lngMaxRireki
+            Dim cmd As New OleDb.OleDbCommand With {.Connection = cn, .CommandText = "INSERT INTO UMA_RACE (Year, MonthDay, JyoCD, RaceNum, Wakuban, Umaban, KettoNum, DataKubun, Futan) VALUES (?, '0101', '05', '01', '1', '01', ?, '7', '550')"}
+            cmd.Parameters.AddWithValue("", CStr(y))
+            cmd.Parameters.AddWithValue("", U_KettoNum(2))
+            cmd.ExecuteNonQuery()
+        Next
+        cn.Close()
+        Assert.True(Module26.funRaceReadJRA("中山", #12/12/2026#, 1))
+        Assert.Equal(#11/29/2026#, U_date(2, 1))
+    End Sub
+
+    <Fact>
+    Public Sub ALoadThatCannotWriteSaysSoAndKeepsTheStamp()
+        StartVan()
+        Dim cn As ADODB.Connection = Open("JraVanDB.mdb")
+        cn.Execute("DROP TABLE RACE")
+        cn.Close()
+        Dim seen As List(Of String) = TestApp.Answering(AddressOf Module25.modLoadDataLab, DialogResult.OK)
+        Assert.StartsWith("DataLab.から読込めません。", seen.Single())
+        Assert.Equal("00000000000000", New cIni(F_appPath() & "\Jra.ini").GetIniString("SpAnalyzer", "DataLab", "00000000000000"))
     End Sub
 
     <Fact>

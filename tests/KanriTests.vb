@@ -68,6 +68,14 @@ Public Class KanriTests
     End Sub
 
     <Fact>
+    Public Sub DayPatrolOfADayWithoutMeetingCompletes()
+        Kanri().Show()
+        Kanri().TextBox1.Text = "2026/12/19"
+        Assert.Equal({"巡回を完了"}, TestApp.Answering(AddressOf Kanri().Button1.PerformClick, DialogResult.OK))
+        Assert.True(File.Exists(drive & "/VB/JraSpAnalyzerGOLD/認証/261219/jraindex.html"))
+    End Sub
+
+    <Fact>
     Public Sub PeriodPatrolRunsEachMeetingDayWithoutAMessagePerDay()
         TestApp.AddRow(F_appPath() & "\narbase.dat", "INSERT INTO T_kaisai (Year, MonthDay, JyoCD, Kaiji, Nichiji) VALUES (?, ?, ?, ?, ?)", "2026", "1129", "05", "05", "08")
 
@@ -123,5 +131,26 @@ Public Class KanriTests
         Dim nar As String = drive & "/VB/NarTipsterGOLD/情報ファイル/GOLD情報ファイル" & Format(Now, "yyMMdd") & ".nar"
         Assert.Equal({CStr(Today)}, Query(nar, "SELECT * FROM version", "newDate"))
         Assert.Empty(Query(nar, "SELECT * FROM T_kaisai", "Year"))
+    End Sub
+
+    <Fact>
+    Public Sub GoldInfoFilePassesOverRacesWithoutRunnersOrClassMeanTime()
+        ' 東京 11/29 has no runner rows; 東京 11/22's class has no mean time in the master file
+        TestApp.AddRow(F_appPath() & "\JraVanDB.mdb", "DELETE FROM UMA_RACE WHERE MonthDay = ?", "1129")
+        Kanri().Show()
+        Kanri().cmbTarNen.Text = "2026"
+        Assert.Empty(TestApp.Answering(AddressOf Kanri().Button3.PerformClick))
+        Assert.Equal("complete!!", Kanri().StatusLabel1.Text)
+        Assert.Equal({"202605050602 99.70"}, Query(drive & "/VB/JraSpAnalyzerGOLD/DB/jra_data.mdb", "SELECT * FROM T_Rdata WHERE R_time > 0", "R_code", "R_time"))
+    End Sub
+
+    <Fact>
+    Public Sub GoldInfoFileOfLastYearHasItsLastMeetingDay()
+        Dim year As String = CStr(Today.Year - 1)
+        TestApp.AddRow(F_appPath() & "\JraVanDB.mdb", "INSERT INTO SCHEDULE (Year, MonthDay, JyoCD) VALUES (?, '1231', '05')", year)
+        Kanri().Show()
+        Kanri().cmbTarNen.Text = year
+        Assert.Empty(TestApp.Answering(AddressOf Kanri().Button3.PerformClick))
+        Assert.Equal(2, Query(drive & "/VB/NarTipsterGOLD/DB/motofile.mdb", "SELECT * FROM T_sisuu WHERE S_date = #" & year & "/12/31#", "S_siba").Count)
     End Sub
 End Class

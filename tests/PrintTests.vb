@@ -61,6 +61,57 @@ Public Class PrintTests
         Assert.False(Inked(page, New Rectangle(120, 300, 900, 300)))
     End Sub
 
+    ' GridTests' race with runners 4 to 18, each with one 東京 run of 2024/04/28 (index 60, runner 18: 99).
+    <Fact>
+    Public Sub EighteenRunnersAreRankedPrintedAndNoted()
+        Dim f As frm00Main = GridTests.ShowRace(Sub()
+                                                    R_tousuu = 18
+                                                    For i As Integer = 4 To 18
+                                                        U_waku(i, 0) = Math.Min(8, (i + 1) \ 2)
+                                                        U_name(i) = "ウマ" & i
+                                                        GridTests.Run(i, 1, #4/28/2024#, "Ｊ東京", 0, i, 95.0F, If(i = 18, 99, 60))
+                                                    Next
+                                                    GridTests.TrackVariant(#4/28/2024#, 1)
+                                                End Sub)
+        Assert.Equal("◎", sirusi(18))
+        ' five rows of charts: runners 17 and 18 alone in the fifth
+        Dim page As Bitmap = DrawPage("Module19")
+        Assert.True(Inked(page, New Rectangle(120, 640, 200, 80)), "runner 17")
+        Assert.True(Inked(page, New Rectangle(362, 640, 200, 80)), "runner 18")
+        Assert.False(Inked(page, New Rectangle(604, 640, 200, 80)))
+        ' the 馬柱 picture's note under the last row
+        drawPrintBacyuPicture()
+        Assert.True(Inked(CType(f.Picture3.Image, Bitmap), New Rectangle(12, 2372, 600, 24)))
+    End Sub
+
+    <Fact>
+    Public Sub BacyuPictureShowsGateNumbersAndOnlyRunsBeforeTheRace()
+        Dim f As frm00Main = GridTests.ShowRace()
+        drawPrintBacyuPicture()
+        Dim first As Bitmap = CType(f.Picture3.Image.Clone(), Bitmap)
+        ' runner 2's gate number, white on the black of gate 2
+        Dim white As Boolean = False
+        For x As Integer = 2 To 28
+            For y As Integer = 162 To 285
+                If first.GetPixel(x, y).R > 200 Then white = True
+            Next
+        Next
+        Assert.True(white)
+
+        ' The same race once runner 3 has run again after it: its row of past runs is unchanged.
+        GridTests.ShowRace(Sub()
+                               GridTests.Run(3, 2, #2/18/2024#, "Ｊ東京", 1, 5, 96.5F, 60)
+                               GridTests.Run(3, 1, #6/2/2024#, "Ｊ東京", 0, 1, 0, 0)
+                           End Sub)
+        drawPrintBacyuPicture()
+        Dim second As Bitmap = CType(f.Picture3.Image, Bitmap)
+        For x As Integer = 700 To 2899 Step 5
+            For y As Integer = 290 To 416 Step 5
+                Assert.Equal(first.GetPixel(x, y), second.GetPixel(x, y))
+            Next
+        Next
+    End Sub
+
     <Fact>
     Public Sub BacyuPageHoldsTheRaceCard()
         GridTests.ShowRace()
