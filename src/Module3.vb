@@ -178,6 +178,7 @@ Module Module3
         g.Dispose() : gFont.Dispose()
 
         ''Bitmapをピクチャボックスに表示する
+        If frm00Main.PictureGraphAll.Image IsNot Nothing Then frm00Main.PictureGraphAll.Image.Dispose()
         frm00Main.PictureGraphAll.Image = bmp
 
         frm00Main.PictureGraphAll.Visible = False
