@@ -34,7 +34,7 @@ Module Module12
         Dim tekiyou(3) As String
         Dim tmpBitmap As Bitmap
         Dim tmpFont As Font
-        Dim Picture6 As PictureBox = frm00Main.PictureDetail
+        Dim picDetail As PictureBox = frm00Main.PictureDetail
         Dim tmpGraph As Graphics
         Dim strTyoku As String
 
@@ -44,9 +44,9 @@ Module Module12
                 'あたり判定（x軸のみ）
                 If ((graphX(retu) - 6) < X And (graphX(retu) + 6) > X) Then
 
-                    tmpBitmap = New Bitmap(Picture6.Width, Picture6.Height)
+                    tmpBitmap = New Bitmap(picDetail.Width, picDetail.Height)
                     tmpGraph = Graphics.FromImage(tmpBitmap)
-                    tmpGraph.Clear(Picture6.BackColor)
+                    tmpGraph.Clear(picDetail.BackColor)
 
                     tmpFont = New Font("MS UI Gothic", 9)
 
@@ -85,11 +85,11 @@ Module Module12
                     tmpGraph.DrawString(strTyoku, tmpFont, Brushes.Black, 1, 1)
                     tmpGraph.Dispose() : tmpFont.Dispose()
 
-                    If Picture6.Image IsNot Nothing Then Picture6.Image.Dispose()
-                    Picture6.Image = tmpBitmap
+                    If picDetail.Image IsNot Nothing Then picDetail.Image.Dispose()
+                    picDetail.Image = tmpBitmap
                     Exit For
                 Else
-                    Picture6.Visible = False
+                    picDetail.Visible = False
                 End If
             End If
         Next
@@ -100,9 +100,9 @@ Module Module12
         End If
         ' X and Y are relative to Picture1, so adding its location places the panel at the cursor
         ' in form coordinates.
-        Picture6.Location = New Point(X + frm00Main.Picture1.Location.X, Y + frm00Main.Picture1.Location.Y)
-        Picture6.Visible = True
-        Picture6 = Nothing
+        picDetail.Location = New Point(X + frm00Main.Picture1.Location.X, Y + frm00Main.Picture1.Location.Y)
+        picDetail.Visible = True
+        picDetail = Nothing
 
     End Sub
 
@@ -235,7 +235,7 @@ Module Module12
         For retu = 0 To lngMaxRireki
             If U_zyo(U_no, retu) <> "" Then
                 If U_sisuu(U_no, retu) <> 0 Then
-                    X1 = Sx + Gw * (1 + ((DateDiff(DateInterval.Day, R_date, U_date(U_no, retu), FirstDayOfWeek.Sunday) - GraphShift) / 420))
+                    X1 = Sx + Gw * (1 + ((DateDiff(DateInterval.Day, R_date, U_date(U_no, retu), FirstDayOfWeek.Sunday) - GraphShift) / tarkikan))
                     Dim tmpBaba As Single
                     ' Going code 1 plots at 100, and each higher code sits 5% lower. The legend
                     ' covers codes 1 to 4.
@@ -298,7 +298,7 @@ Err_btnSave_Click:
         For retu = 0 To lngMaxRireki
             If U_zyo(U_no, retu) <> "" Then
                 If U_sisuu(U_no, retu) <> 0 Then
-                    X1 = Sx + Gw * (1 + ((DateDiff(DateInterval.Day, R_date, U_date(U_no, retu), FirstDayOfWeek.Sunday) - GraphShift) / 420))
+                    X1 = Sx + Gw * (1 + ((DateDiff(DateInterval.Day, R_date, U_date(U_no, retu), FirstDayOfWeek.Sunday) - GraphShift) / tarkikan))
                     Dim tmpTuka As Single
                     ' Corner positions 1 to 9 step down 5% from the top (1 gives 100, 9 gives 60).
                     ' 10th or worse is pinned to the middle line.
@@ -348,7 +348,7 @@ Err_btnSave_Click:
         For retu = 0 To lngMaxRireki
             If U_zyo(U_no, retu) <> "" Then
                 If U_sisuu(U_no, retu) <> 0 Then
-                    X1 = Sx + Gw * (1 + ((DateDiff(DateInterval.Day, R_date, U_date(U_no, retu), FirstDayOfWeek.Sunday) - GraphShift) / 420))
+                    X1 = Sx + Gw * (1 + ((DateDiff(DateInterval.Day, R_date, U_date(U_no, retu), FirstDayOfWeek.Sunday) - GraphShift) / tarkikan))
                     Dim tmpWaku As Single
                     ' Draws use the lower band: draw 1 at 40, draw 8 at 5.
                     tmpWaku = 40 - ((U_waku(U_no, retu) - 1) * 5)
@@ -396,7 +396,7 @@ Err_btnSave_Click:
                     If tmpTaizyu = 0 Then
                         tmpTaizyu = U_taizyu(U_no, retu)
                     End If
-                    X1 = Sx + Gw * (1 + ((DateDiff(DateInterval.Day, R_date, U_date(U_no, retu), FirstDayOfWeek.Sunday) - GraphShift) / 420))
+                    X1 = Sx + Gw * (1 + ((DateDiff(DateInterval.Day, R_date, U_date(U_no, retu), FirstDayOfWeek.Sunday) - GraphShift) / tarkikan))
                     ' Weight is plotted as change from the first nonzero weight in the loop,
                     ' centred on 50. A race 6 kg heavier than that baseline plots at 56. Row 0 is
                     ' included, so its weight is the baseline when it is nonzero.
@@ -447,7 +447,7 @@ Err_btnSave_Click:
 
         For retu = 0 To lngMaxRireki
             If U_zyo(U_no, retu) <> "" Then
-                X1 = Sx + Gw * (1 + ((DateDiff(DateInterval.Day, R_date, U_date(U_no, retu), FirstDayOfWeek.Sunday) - GraphShift) / 420))
+                X1 = Sx + Gw * (1 + ((DateDiff(DateInterval.Day, R_date, U_date(U_no, retu), FirstDayOfWeek.Sunday) - GraphShift) / tarkikan))
                 ' graphX is where drawDetail gets its hover positions. It is set for every race
                 ' with a venue, including races with no index.
                 graphX(retu) = X1
@@ -504,7 +504,7 @@ Err_btnSave_Click:
         For retu = 0 To lngMaxRireki
             If U_zyo(U_no, retu) <> "" Then
                 If U_cyaku(U_no, retu) <> 0 Then
-                    X1 = Sx + Gw * (1 + ((DateDiff(DateInterval.Day, R_date, U_date(U_no, retu), FirstDayOfWeek.Sunday) - GraphShift) / 420))
+                    X1 = Sx + Gw * (1 + ((DateDiff(DateInterval.Day, R_date, U_date(U_no, retu), FirstDayOfWeek.Sunday) - GraphShift) / tarkikan))
                     Dim tmpCyaku As Single
                     ' Finishing position p plots at 100 - (p-1)*5, the same scale as corner
                     ' position. A 0 breaks the line.
@@ -545,36 +545,36 @@ Err_btnSave_Click:
     Private Sub U_label()
 
         Dim normalFont As Font = New Font("MS UI Gothic", 10)
-        Dim strTemp1, strTemp2 As String
+        Dim strSenkou, strHeader As String
 
         Select Case anaSenkou(U_no, 0)
             Case 0
 
-                strTemp1 = ""
+                strSenkou = ""
 
             Case Is < 2
                 '逃げ
 
-                strTemp1 = "逃"
+                strSenkou = "逃"
             Case Is < 3
                 '先行
 
-                strTemp1 = "先"
+                strSenkou = "先"
             Case Is < 6
                 '差し
 
-                strTemp1 = "差"
+                strSenkou = "差"
             Case Else
                 '追込み
 
-                strTemp1 = "追"
+                strSenkou = "追"
         End Select
 
 
         ' The header sits in the Sy strip above the frame. "##" formatting prints nothing for an
         ' average or maximum of 0.
-        strTemp2 = sirusi(U_no) & U_waku(U_no, 0) & "枠" & U_no & "番 " & U_name(U_no) & " " & U_seirei(U_no) & " " & U_taizyu(U_no, 0) & " " & U_kisyu(U_no, 0) & "(" & U_hutan(U_no, 0) & ")" & " 平均指数" & Format(spAve(U_no, 0), "##") & " 最高指数" & Format(spMax(U_no, 0), "##") & " " & U_kyakusitu(U_no, 0)
-        g.DrawString(strTemp2, normalFont, Brushes.Black, Sx, 0) ' フォントオブジェクトを使用して文字描画
+        strHeader = sirusi(U_no) & U_waku(U_no, 0) & "枠" & U_no & "番 " & U_name(U_no) & " " & U_seirei(U_no) & " " & U_taizyu(U_no, 0) & " " & U_kisyu(U_no, 0) & "(" & U_hutan(U_no, 0) & ")" & " 平均指数" & Format(spAve(U_no, 0), "##") & " 最高指数" & Format(spMax(U_no, 0), "##") & " " & U_kyakusitu(U_no, 0)
+        g.DrawString(strHeader, normalFont, Brushes.Black, Sx, 0) ' フォントオブジェクトを使用して文字描画
 
         On Error GoTo 0
     End Sub
@@ -597,7 +597,7 @@ Err_btnSave_Click:
             If U_zyo(U_no, retu) <> "" Then
                 If U_sisuu3f(U_no, retu) <> 0 Then
 
-                    X1 = Sx + Gw * (1 + ((DateDiff(DateInterval.Day, R_date, U_date(U_no, retu), FirstDayOfWeek.Sunday) - GraphShift) / 420))
+                    X1 = Sx + Gw * (1 + ((DateDiff(DateInterval.Day, R_date, U_date(U_no, retu), FirstDayOfWeek.Sunday) - GraphShift) / tarkikan))
                     Dim tmpSisuu As Single
 
                     ' Indexes are shifted by lngOrigin and clamped to 0..100 so points stay inside
@@ -668,7 +668,7 @@ Err_btnSave_Click:
                     ' Maps the race date onto a 420-day window ending at R_date. With GraphShift
                     ' 0, a race 210 days before R_date lands at Sx + Gw/2, and one 420 days before
                     ' lands at Sx. Older races get an X left of Sx.
-                    X1 = Sx + Gw * (1 + ((DateDiff(DateInterval.Day, R_date, U_date(U_no, retu), FirstDayOfWeek.Sunday) - GraphShift) / 420))
+                    X1 = Sx + Gw * (1 + ((DateDiff(DateInterval.Day, R_date, U_date(U_no, retu), FirstDayOfWeek.Sunday) - GraphShift) / tarkikan))
                     Dim tmpSisuu As Single
                     Dim tmpSisuu03 As Single = U_sisuu(U_no, retu) - lngOrigin
                     If tmpSisuu03 > 100 Then
@@ -715,10 +715,9 @@ Err_btnSave_Click:
 
 
                     ' ｙ座標で文字表示の高さを変える
-                    Dim tmpSisuu2 As Single = U_sisuu(U_no, retu) - lngOrigin
                     ' This test uses the unclamped value. Above 98 the label goes below the point,
                     ' because Y1 - 25 at the top of the frame would be above the canvas.
-                    If tmpSisuu2 > 98 Then
+                    If tmpSisuu03 > 98 Then
 
                         g.DrawString(tmpZyo & Format(U_sisuu(U_no, retu), "#00"), drFont, Brushes.Black, X1 - 8, Y1 + 10)
                     Else
@@ -808,23 +807,23 @@ Err_btnSave_Click:
         Next
         retu = 6
         For gyo = 0 To retu Step 1
-            Dim tmpVar2
+            Dim tmpLabelShift
             ' The last date label sits at the right edge. It is moved 10 px further left when
             ' GraphShift is 0, and 10 px right of the usual offset otherwise.
             If gyo = retu Then
 
                 If GraphShift = 0 Then
-                    tmpVar2 = 10
+                    tmpLabelShift = 10
                 Else
-                    tmpVar2 = -10
+                    tmpLabelShift = -10
                 End If
             Else
-                tmpVar2 = 0
+                tmpLabelShift = 0
             End If
-            X1 = Sx + (Gw / retu * gyo) - 10 - tmpVar2
+            X1 = Sx + (Gw / retu * gyo) - 10 - tmpLabelShift
             Y1 = Sy + Gh + 5
             ' Six 70-day steps span the 420-day window.
-            g.DrawString(Format(R_date.AddDays(-420 + (70 * gyo) + GraphShift), "M/d"), normalFont, Brushes.Black, X1, Y1) ' フォントオブジェクトを使用して文字描画
+            g.DrawString(Format(R_date.AddDays(-tarkikan + (70 * gyo) + GraphShift), "M/d"), normalFont, Brushes.Black, X1, Y1) ' フォントオブジェクトを使用して文字描画
         Next
 
         ' 基準スピード指数線
