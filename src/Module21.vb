@@ -19,44 +19,42 @@ Module Module21
         ' Keys start at index 1, and the array stays one slot larger than the keys found, so its
         ' last slot is always empty.
         ReDim TaisenRace(1)
-        Dim c1 As Integer
-        Dim q1, q2 As Long
+        Dim jOffset As Integer
+        Dim q2 As Long
         Dim qweek1, qweek2 As Date
         Dim jyunjo As Long
-        Dim tyakuNo As String
-        q1 = 1
-        Dim temp As Long = 1
-        Dim tempLeft, tempRight As Long
-        Dim tempRight2 As Long
-        tempLeft = R_tousuu - 1
-        tarNo = q1
-        Do While tarNo <= tempLeft
+        Dim tarKey As String
+        Dim keyCount As Long = 1
+        Dim lastTarNo As Long
+        Dim RirekiNo2 As Long
+        lastTarNo = R_tousuu - 1
+        tarNo = 1
+        Do While tarNo <= lastTarNo
             RirekiNo = 1
             Do While RirekiNo <= lngMaxRireki
-                tempRight = R_tousuu
-                For q2 = tarNo + 1 To tempRight
-                    For tempRight2 = 1 To lngMaxRireki
+                For q2 = tarNo + 1 To R_tousuu
+                    For RirekiNo2 = 1 To lngMaxRireki
                         ' A race counts when venue, date and race number all match and neither
                         ' venue is empty. Only later runners are compared, so each pair of runners
                         ' is checked once.
-                        If U_zyo(tarNo, RirekiNo) = U_zyo(q2, tempRight2) And _
-                               U_date(tarNo, RirekiNo) = U_date(q2, tempRight2) And _
-                               U_rno(tarNo, RirekiNo) = U_rno(q2, tempRight2) And _
-                               U_zyo(tarNo, RirekiNo) <> "" And U_zyo(q2, tempRight2) <> "" Then
+                        If U_zyo(tarNo, RirekiNo) = U_zyo(q2, RirekiNo2) And _
+                               U_date(tarNo, RirekiNo) = U_date(q2, RirekiNo2) And _
+                               U_rno(tarNo, RirekiNo) = U_rno(q2, RirekiNo2) And _
+                               U_zyo(tarNo, RirekiNo) <> "" And U_zyo(q2, RirekiNo2) <> "" Then
                             ' The key is the venue (2 characters, or 3 with the "Ｊ" prefix), then
                             ' yyMMdd, then a 2-digit race number. Race 7 becomes "07", giving a
                             ' 10- or 11-character key.
-                            TaisenRace(temp) = U_zyo(tarNo, RirekiNo) & Format(U_date(tarNo, RirekiNo), "yyMMdd") _
+                            TaisenRace(keyCount) = U_zyo(tarNo, RirekiNo) & Format(U_date(tarNo, RirekiNo), "yyMMdd") _
                                                 & Format(U_rno(tarNo, RirekiNo), "00")
-                            temp = temp + 1
-                            ReDim Preserve TaisenRace(temp)
+                            keyCount = keyCount + 1
+                            ReDim Preserve TaisenRace(keyCount)
                             Exit For
                         End If
-                    Next tempRight2
-                    ' After Exit For, tempRight2 holds the matched slot; with no match it ends at
+                    Next RirekiNo2
+                    ' After Exit For, RirekiNo2 holds the matched slot; with no match it ends at
                     ' lngMaxRireki + 1. A match below the last slot stops the scan of further
                     ' runners. Any duplicates are blanked below.
-                    If tempRight2 < lngMaxRireki Then
+                    If RirekiNo2 < lngMaxRireki Then
                         Exit For
                     End If
                 Next q2
@@ -74,45 +72,45 @@ Module Module21
             Next q2
         Next tarNo
 
-        temp = 0
-        ' Packs the kept keys into TaisenRaceZyun(1..temp), leaving slot 0 unused, and temp ends
+        keyCount = 0
+        ' Packs the kept keys into TaisenRaceZyun(1..keyCount), leaving slot 0 unused, and keyCount ends
         ' as the race count.
         For tarNo = 1 To UBound(TaisenRace)
             If TaisenRace(tarNo) <> "" Then
-                temp = temp + 1
-                ReDim Preserve TaisenRaceZyun(temp)
-                TaisenRaceZyun(temp) = TaisenRace(tarNo)
+                keyCount = keyCount + 1
+                ReDim Preserve TaisenRaceZyun(keyCount)
+                TaisenRaceZyun(keyCount) = TaisenRace(tarNo)
             End If
         Next tarNo
         ' Insertion sort, newest date first. Only the date is compared, so races on the same day
         ' keep their discovery order. The "Ｊ" prefix moves the date one character right.
-        If temp > 0 Then
+        If keyCount > 0 Then
             For tarNo = 2 To UBound(TaisenRaceZyun)
                 If Mid(TaisenRaceZyun(tarNo), 1, 1) = "Ｊ" Then
-                    c1 = 1
+                    jOffset = 1
                 Else
-                    c1 = 0
+                    jOffset = 0
                 End If
                 ' CDate reads "yy/MM/dd" text, so the parse depends on the culture accepting that
                 ' order.
-                qweek2 = CDate(Mid(TaisenRaceZyun(tarNo), 3 + c1, 2) & "/" & Mid(TaisenRaceZyun(tarNo), 5 + c1, 2) _
-                                & "/" & Mid(TaisenRaceZyun(tarNo), 7 + c1, 2))
+                qweek2 = CDate(Mid(TaisenRaceZyun(tarNo), 3 + jOffset, 2) & "/" & Mid(TaisenRaceZyun(tarNo), 5 + jOffset, 2) _
+                                & "/" & Mid(TaisenRaceZyun(tarNo), 7 + jOffset, 2))
                 For q2 = 1 To tarNo - 1
                     If Mid(TaisenRaceZyun(q2), 1, 1) = "Ｊ" Then
-                        c1 = 1
+                        jOffset = 1
                     Else
-                        c1 = 0
+                        jOffset = 0
                     End If
-                    qweek1 = CDate(Mid(TaisenRaceZyun(q2), 3 + c1, 2) & "/" & Mid(TaisenRaceZyun(q2), 5 + c1, 2) _
-                                    & "/" & Mid(TaisenRaceZyun(q2), 7 + c1, 2))
+                    qweek1 = CDate(Mid(TaisenRaceZyun(q2), 3 + jOffset, 2) & "/" & Mid(TaisenRaceZyun(q2), 5 + jOffset, 2) _
+                                    & "/" & Mid(TaisenRaceZyun(q2), 7 + jOffset, 2))
                     If qweek1 < qweek2 Then
-                        tyakuNo = TaisenRaceZyun(tarNo)
+                        tarKey = TaisenRaceZyun(tarNo)
                         ' Shifts entries down one place. The last step writes slot q2, which the
                         ' next line replaces. When q2 = 1 it reads slot 0, which exists.
                         For jyunjo = tarNo To q2 Step -1
                             TaisenRaceZyun(jyunjo) = TaisenRaceZyun(jyunjo - 1)
                         Next jyunjo
-                        TaisenRaceZyun(q2) = tyakuNo
+                        TaisenRaceZyun(q2) = tarKey
                         Exit For
                     End If
                 Next q2
@@ -120,7 +118,7 @@ Module Module21
         End If
         '同時出力
 
-        Call WriteGridTaisen(temp)
+        Call WriteGridTaisen(keyCount)
         Exit Sub
 errShori:
         On Error GoTo 0
@@ -131,12 +129,12 @@ errShori:
     ''' from 7 on, and row q1 - 1 is runner q1.
     ''' </summary>
     Private Sub WriteGridTaisen(ByVal taiCount As Integer)
-        Dim c1 As Integer
+        Dim jOffset As Integer
         Dim qweek1 As Date
-        Dim slen As Integer
+        Dim raceNo As Integer
         Dim zyo As String
         Dim sibaDa As String
-        Dim jyunjo As Integer
+        Dim kyori As Integer
         Dim q1, q2 As Integer
         Dim vLoop As Integer
         With frm00Main.gridTaisen
@@ -229,27 +227,27 @@ errShori:
             Next q2
             For vLoop = 1 To UBound(TaisenRaceZyun)
                 If Mid(TaisenRaceZyun(vLoop), 1, 1) = "Ｊ" Then
-                    c1 = 1
+                    jOffset = 1
                 Else
-                    c1 = 0
+                    jOffset = 0
                 End If
-                jyunjo = 0
-                zyo = Mid(TaisenRaceZyun(vLoop), 1, 2 + c1)
-                qweek1 = CDate(Mid(TaisenRaceZyun(vLoop), 3 + c1, 2) & "/" & Mid(TaisenRaceZyun(vLoop), 5 + c1, 2) _
-                                & "/" & Mid(TaisenRaceZyun(vLoop), 7 + c1, 2))
-                ' slen holds the race number.
-                slen = CInt(Mid(TaisenRaceZyun(vLoop), 9 + c1, 2))
+                kyori = 0
+                zyo = Mid(TaisenRaceZyun(vLoop), 1, 2 + jOffset)
+                qweek1 = CDate(Mid(TaisenRaceZyun(vLoop), 3 + jOffset, 2) & "/" & Mid(TaisenRaceZyun(vLoop), 5 + jOffset, 2) _
+                                & "/" & Mid(TaisenRaceZyun(vLoop), 7 + jOffset, 2))
+                ' raceNo holds the race number.
+                raceNo = CInt(Mid(TaisenRaceZyun(vLoop), 9 + jOffset, 2))
                 ' The header comes from the first runner whose entry has a nonzero distance.
                 ' History slot 0 is searched here as well.
                 For q2 = 1 To R_tousuu
-                    If jyunjo > 0 Then
+                    If kyori > 0 Then
                         Exit For
                     End If
                     For q1 = 0 To lngMaxRireki
                         If U_zyo(q2, q1) = zyo And _
                                 U_date(q2, q1) = qweek1 And _
-                                U_rno(q2, q1) = slen Then
-                            jyunjo = U_kyori(q2, q1)
+                                U_rno(q2, q1) = raceNo Then
+                            kyori = U_kyori(q2, q1)
                             If U_siba(q2, q1) = 0 Then
                                 sibaDa = "D"
                             Else
@@ -260,12 +258,12 @@ errShori:
                     Next q1
                 Next q2
                 ' Example header: venue, "MM/dd", then surface and distance such as "芝1600".
-                frm00Main.gridTaisen.Columns(vLoop + 6).HeaderText = zyo & vbCrLf & Format(qweek1, "MM/dd") & vbCrLf & sibaDa & jyunjo
+                frm00Main.gridTaisen.Columns(vLoop + 6).HeaderText = zyo & vbCrLf & Format(qweek1, "MM/dd") & vbCrLf & sibaDa & kyori
                 For q2 = 1 To R_tousuu
                     For q1 = 0 To lngMaxRireki
                         If U_zyo(q2, q1) = zyo And _
                                 U_date(q2, q1) = qweek1 And _
-                                U_rno(q2, q1) = slen Then
+                                U_rno(q2, q1) = raceNo Then
                             ' A finish of 2 with index 85.4 shows as "2着 85".
                             frm00Main.gridTaisen.Item(vLoop + 6, q2 - 1).Value = U_cyaku(q2, q1) & "着 " & Format(U_sisuu(q2, q1), "#0")
                             Exit For
