@@ -108,8 +108,8 @@ Module Module26
         Dim strWork As String
         Dim strNameRy As String
         Dim datWork As Date
-        Dim iiii As Integer
-        Dim iiiii As Integer
+        Dim RirekiNo As Integer
+        Dim tukaNo As Integer
 
         Dim adoD As New ADODB.Recordset
         Dim adoU As New ADODB.Recordset
@@ -329,7 +329,7 @@ Module Module26
             adoD.Open(strAnswer, dbCon01, 1, 3)
 
             ' Counts only the rows that are kept, so the slots stay contiguous from 1.
-            iiii = 0
+            RirekiNo = 0
 
             If adoD.RecordCount > 0 Then
 
@@ -345,13 +345,13 @@ Module Module26
 
                         ' Only runs strictly before this race's date are kept, so this race's own
                         ' row and any later ones are excluded, and no more than lngMaxRireki runs.
-                        If R_date > datWork And iiii < lngMaxRireki Then '出走情報なのか
+                        If R_date > datWork And RirekiNo < lngMaxRireki Then '出走情報なのか
                             If adoD.Fields("DataKubun").Value = "7" Or adoD.Fields("DataKubun").Value = "A" Or adoD.Fields("DataKubun").Value = "B" Then '情報が確定なのか
 
-                                iiii = iiii + 1
-                                U_date(i, iiii) = datWork
+                                RirekiNo = RirekiNo + 1
+                                U_date(i, RirekiNo) = datWork
 
-                                U_zyoCode(i, iiii) = adoD.Fields("JyoCD").Value
+                                U_zyoCode(i, RirekiNo) = adoD.Fields("JyoCD").Value
 
                                 ' Numeric course codes up to 10 get the same full-width prefix as
                                 ' R_zyo. Other codes, and non-numeric ones, get the plain name.
@@ -359,34 +359,34 @@ Module Module26
 
                                     Select Case CInt(adoD.Fields("JyoCD").Value)
                                         Case Is <= 10 '中央競馬所属
-                                            U_zyo(i, iiii) = "Ｊ" & objCodeConv.GetCodeName("2001", adoD.Fields("JyoCD").Value, 3)
+                                            U_zyo(i, RirekiNo) = "Ｊ" & objCodeConv.GetCodeName("2001", adoD.Fields("JyoCD").Value, 3)
                                         Case Else 'ローカル
-                                            U_zyo(i, iiii) = objCodeConv.GetCodeName("2001", adoD.Fields("JyoCD").Value, 3)
+                                            U_zyo(i, RirekiNo) = objCodeConv.GetCodeName("2001", adoD.Fields("JyoCD").Value, 3)
                                     End Select
 
                                 Else
-                                    U_zyo(i, iiii) = objCodeConv.GetCodeName("2001", adoD.Fields("JyoCD").Value, 3)
+                                    U_zyo(i, RirekiNo) = objCodeConv.GetCodeName("2001", adoD.Fields("JyoCD").Value, 3)
                                 End If
 
 
-                                U_rno(i, iiii) = adoD.Fields("RaceNum").Value
-                                U_waku(i, iiii) = adoD.Fields("Wakuban").Value
-                                U_no02(i, iiii) = adoD.Fields("Umaban").Value
+                                U_rno(i, RirekiNo) = adoD.Fields("RaceNum").Value
+                                U_waku(i, RirekiNo) = adoD.Fields("Wakuban").Value
+                                U_no02(i, RirekiNo) = adoD.Fields("Umaban").Value
 
                                 If IsDBNull(adoD.Fields("Futan").Value) = False Then
-                                    U_hutan(i, iiii) = adoD.Fields("Futan").Value / 10
+                                    U_hutan(i, RirekiNo) = adoD.Fields("Futan").Value / 10
                                 End If
 
                                 If IsDBNull(adoD.Fields("KisyuRyakusyo").Value) = False Then
-                                    U_kisyu(i, iiii) = adoD.Fields("KisyuRyakusyo").Value
+                                    U_kisyu(i, RirekiNo) = adoD.Fields("KisyuRyakusyo").Value
                                 End If
 
                                 If IsNumeric(adoD.Fields("BaTaijyu").Value) = True Then
-                                    U_taizyu(i, iiii) = adoD.Fields("BaTaijyu").Value
+                                    U_taizyu(i, RirekiNo) = adoD.Fields("BaTaijyu").Value
                                 End If
 
                                 If IsNumeric(adoD.Fields("KakuteiJyuni").Value) = True Then
-                                    U_cyaku(i, iiii) = adoD.Fields("KakuteiJyuni").Value
+                                    U_cyaku(i, RirekiNo) = adoD.Fields("KakuteiJyuni").Value
 
                                 End If
 
@@ -398,27 +398,27 @@ Module Module26
                                     strWork = adoD.Fields("Time").Value
                                     ' Time is read as m ss f, so "1345" gives 1*60 + 34 + 0.5 =
                                     ' 94.5 seconds.
-                                    U_time(i, iiii) = CDbl(Mid(strWork, 1, 1)) * 60 + CDbl(Mid(strWork, 2, 2)) + CDbl(Mid(strWork, 4, 1)) / 10
+                                    U_time(i, RirekiNo) = CDbl(Mid(strWork, 1, 1)) * 60 + CDbl(Mid(strWork, 2, 2)) + CDbl(Mid(strWork, 4, 1)) / 10
                                     ' HaronTimeL3 is read as ss f, so "345" gives 34.5.
-                                    U_3f(i, iiii) = CDbl(Mid(adoD.Fields("HaronTimeL3").Value, 1, 2)) + CDbl(Mid(adoD.Fields("HaronTimeL3").Value, 3, 1)) / 10
+                                    U_3f(i, RirekiNo) = CDbl(Mid(adoD.Fields("HaronTimeL3").Value, 1, 2)) + CDbl(Mid(adoD.Fields("HaronTimeL3").Value, 3, 1)) / 10
 
-                                    U_ninki(i, iiii) = CInt(adoD.Fields("Ninki").Value)
+                                    U_ninki(i, RirekiNo) = CInt(adoD.Fields("Ninki").Value)
                                     ' TimeDiff is a sign character followed by ss f. "+005" gives
                                     ' 0.5, and "-012" gives 1.2, which is then negated to -1.2.
-                                    U_cyakusa(i, iiii) = CDbl(Mid(adoD.Fields("TimeDiff").Value, 2, 2)) + CDbl(Mid(adoD.Fields("TimeDiff").Value, 4, 1)) / 10
+                                    U_cyakusa(i, RirekiNo) = CDbl(Mid(adoD.Fields("TimeDiff").Value, 2, 2)) + CDbl(Mid(adoD.Fields("TimeDiff").Value, 4, 1)) / 10
 
                                     If Mid(adoD.Fields("TimeDiff").Value, 1, 1) = "-" Then
-                                        U_cyakusa(i, iiii) = U_cyakusa(i, iiii) * -1
+                                        U_cyakusa(i, RirekiNo) = U_cyakusa(i, RirekiNo) * -1
                                     End If
 
                                     ' Corners recorded as "00" are skipped and the rest are packed
                                     ' from index 1. Corners 00, 00, 05, 03 therefore give U_tuka 1
                                     ' = 5 and U_tuka 2 = 3, so the index is not the corner number.
-                                    iiiii = 0
+                                    tukaNo = 0
                                     For jj = 1 To 4
                                         If adoD.Fields("Jyuni" & jj & "c").Value <> "00" Then
-                                            iiiii = iiiii + 1
-                                            U_tuka(i, iiiii, iiii) = CInt(adoD.Fields("Jyuni" & jj & "c").Value)
+                                            tukaNo = tukaNo + 1
+                                            U_tuka(i, tukaNo, RirekiNo) = CInt(adoD.Fields("Jyuni" & jj & "c").Value)
                                         End If
                                     Next
 
@@ -553,8 +553,8 @@ Module Module26
         Dim strWork As String
         Dim strNameRy As String
         Dim datWork As Date
-        Dim iiii As Integer
-        Dim iiiii As Integer
+        Dim RirekiNo As Integer
+        Dim tukaNo As Integer
 
         Call setRedim(18, lngMaxRireki)
 
@@ -747,7 +747,7 @@ Module Module26
 
             strAnswer = "KettoNum = '" & U_KettoNum(i) & "'"
             oleDv = New DataView(oleDs.Tables("dsUma"), strAnswer, "", DataViewRowState.CurrentRows)
-            iiii = 0
+            RirekiNo = 0
 
             If oleDv.Count > 0 Then
 
@@ -756,58 +756,58 @@ Module Module26
                     datWork = oleDv.Item(j)("Year") & "/" & Mid(oleDv.Item(j)("MonthDay"), 1, 2) & "/" & Mid(oleDv.Item(j)("MonthDay"), 3, 2)
 
                     ' As in funSyutuRead, only runs strictly before this race are kept, up to lngMaxRireki.
-                    If R_date > datWork And iiii < lngMaxRireki Then '出走情報なのか
+                    If R_date > datWork And RirekiNo < lngMaxRireki Then '出走情報なのか
                         If oleDv.Item(j)("DataKubun") = "7" Or oleDv.Item(j)("DataKubun") = "A" Or oleDv.Item(j)("DataKubun") = "B" Then '情報が確定なのか
 
-                            iiii = iiii + 1
-                            U_date(i, iiii) = datWork
+                            RirekiNo = RirekiNo + 1
+                            U_date(i, RirekiNo) = datWork
 
-                            U_zyoCode(i, iiii) = oleDv.Item(j)("JyoCD")
+                            U_zyoCode(i, RirekiNo) = oleDv.Item(j)("JyoCD")
                             If IsNumeric(oleDv.Item(j)("JyoCD")) = True Then
 
                                 Select Case CInt(oleDv.Item(j)("JyoCD"))
                                     Case Is <= 10 '中央競馬所属
-                                        U_zyo(i, iiii) = "Ｊ" & objCodeConv.GetCodeName("2001", oleDv.Item(j)("JyoCD"), 3)
+                                        U_zyo(i, RirekiNo) = "Ｊ" & objCodeConv.GetCodeName("2001", oleDv.Item(j)("JyoCD"), 3)
                                     Case Else 'ローカル
-                                        U_zyo(i, iiii) = objCodeConv.GetCodeName("2001", oleDv.Item(j)("JyoCD"), 3)
+                                        U_zyo(i, RirekiNo) = objCodeConv.GetCodeName("2001", oleDv.Item(j)("JyoCD"), 3)
                                 End Select
 
                             Else
-                                U_zyo(i, iiii) = objCodeConv.GetCodeName("2001", oleDv.Item(j)("JyoCD"), 3)
+                                U_zyo(i, RirekiNo) = objCodeConv.GetCodeName("2001", oleDv.Item(j)("JyoCD"), 3)
                             End If
 
 
 
-                            U_rno(i, iiii) = oleDv.Item(j)("RaceNum")
-                            U_waku(i, iiii) = oleDv.Item(j)("Wakuban")
-                            U_no02(i, iiii) = oleDv.Item(j)("Umaban")
-                            U_hutan(i, iiii) = oleDv.Item(j)("Futan") / 10
-                            U_kisyu(i, iiii) = oleDv.Item(j)("KisyuRyakusyo")
+                            U_rno(i, RirekiNo) = oleDv.Item(j)("RaceNum")
+                            U_waku(i, RirekiNo) = oleDv.Item(j)("Wakuban")
+                            U_no02(i, RirekiNo) = oleDv.Item(j)("Umaban")
+                            U_hutan(i, RirekiNo) = oleDv.Item(j)("Futan") / 10
+                            U_kisyu(i, RirekiNo) = oleDv.Item(j)("KisyuRyakusyo")
 
                             If IsNumeric(oleDv.Item(j)("BaTaijyu")) = True Then
-                                U_taizyu(i, iiii) = oleDv.Item(j)("BaTaijyu")
+                                U_taizyu(i, RirekiNo) = oleDv.Item(j)("BaTaijyu")
                             End If
-                            U_cyaku(i, iiii) = oleDv.Item(j)("KakuteiJyuni")
+                            U_cyaku(i, RirekiNo) = oleDv.Item(j)("KakuteiJyuni")
 
 
                             strWork = oleDv.Item(j)("Time")
                             ' Same m ss f conversion as above, but applied without checking the
                             ' finishing position first.
-                            U_time(i, iiii) = CDbl(Mid(strWork, 1, 1)) * 60 + CDbl(Mid(strWork, 2, 2)) + CDbl(Mid(strWork, 4, 1)) / 10
-                            U_3f(i, iiii) = CDbl(Mid(oleDv.Item(j)("HaronTimeL3"), 1, 2)) + CDbl(Mid(oleDv.Item(j)("HaronTimeL3"), 3, 1)) / 10
+                            U_time(i, RirekiNo) = CDbl(Mid(strWork, 1, 1)) * 60 + CDbl(Mid(strWork, 2, 2)) + CDbl(Mid(strWork, 4, 1)) / 10
+                            U_3f(i, RirekiNo) = CDbl(Mid(oleDv.Item(j)("HaronTimeL3"), 1, 2)) + CDbl(Mid(oleDv.Item(j)("HaronTimeL3"), 3, 1)) / 10
 
-                            U_ninki(i, iiii) = CInt(oleDv.Item(j)("Ninki"))
-                            U_cyakusa(i, iiii) = CDbl(Mid(oleDv.Item(j)("TimeDiff"), 2, 2)) + CDbl(Mid(oleDv.Item(j)("TimeDiff"), 4, 1)) / 10
+                            U_ninki(i, RirekiNo) = CInt(oleDv.Item(j)("Ninki"))
+                            U_cyakusa(i, RirekiNo) = CDbl(Mid(oleDv.Item(j)("TimeDiff"), 2, 2)) + CDbl(Mid(oleDv.Item(j)("TimeDiff"), 4, 1)) / 10
 
                             If Mid(oleDv.Item(j)("TimeDiff"), 1, 1) = "-" Then
-                                U_cyakusa(i, iiii) = U_cyakusa(i, iiii) * -1
+                                U_cyakusa(i, RirekiNo) = U_cyakusa(i, RirekiNo) * -1
                             End If
 
-                            iiiii = 0
+                            tukaNo = 0
                             For jj = 1 To 4
                                 If oleDv.Item(j)("Jyuni" & jj & "c") <> "00" Then
-                                    iiiii = iiiii + 1
-                                    U_tuka(i, iiiii, iiii) = CInt(oleDv.Item(j)("Jyuni" & jj & "c"))
+                                    tukaNo = tukaNo + 1
+                                    U_tuka(i, tukaNo, RirekiNo) = CInt(oleDv.Item(j)("Jyuni" & jj & "c"))
                                 End If
                             Next
 

@@ -11,7 +11,7 @@ Module Module29
         Dim Rs01 As New ADODB.Recordset
         Dim Rs02 As New ADODB.Recordset
         Dim SQL As String
-		Dim i As Integer
+		Dim kaisaiYearMonthDay As Integer
 		Dim Year As String
 		Dim MonthDay As String
 		Dim workYearMonthDay As Integer
@@ -27,8 +27,8 @@ Module Module29
         Do Until Rs01.EOF = True
             ' Year and MonthDay are joined as text and then converted, e.g. "2024" & "0315" gives
             ' 20240315. The comparison only orders correctly while MonthDay is always four digits.
-            i = Rs01.Fields("Year").Value & Rs01.Fields("MonthDay").Value
-            If i <= workYearMonthDay Then
+            kaisaiYearMonthDay = Rs01.Fields("Year").Value & Rs01.Fields("MonthDay").Value
+            If kaisaiYearMonthDay <= workYearMonthDay Then
                 Year = Rs01.Fields("Year").Value
                 MonthDay = Rs01.Fields("MonthDay").Value
                 Exit Do
@@ -49,7 +49,7 @@ Module Module29
 		Dim Rs01 As New ADODB.Recordset
 		Dim Rs02 As New ADODB.Recordset
 		Dim SQL As String
-		Dim i As Integer
+		Dim kaisaiYearMonthDay As Integer
 		Dim Year As String
 		Dim MonthDay As String
 		Dim workYearMonthDay As Integer
@@ -65,8 +65,8 @@ Module Module29
 		Call Rs01.Open(SQL, dbCon01, ADODB.CursorTypeEnum.adOpenKeyset, ADODB.LockTypeEnum.adLockOptimistic)
 		
 		Do Until Rs01.EOF = True
-			i = Rs01.Fields("Year").Value & Rs01.Fields("MonthDay").Value
-			If i <= workYearMonthDay Then
+			kaisaiYearMonthDay = Rs01.Fields("Year").Value & Rs01.Fields("MonthDay").Value
+			If kaisaiYearMonthDay <= workYearMonthDay Then
 				Year = Rs01.Fields("Year").Value
 				MonthDay = Rs01.Fields("MonthDay").Value
 				Exit Do
@@ -86,7 +86,7 @@ Module Module29
 		Dim Rs01 As New ADODB.Recordset
 		Dim Rs02 As New ADODB.Recordset
 		Dim SQL As String
-		Dim i As Integer
+		Dim kaisaiYearMonthDay As Integer
 		Dim Year As String
 		Dim MonthDay As String
 		Dim workYearMonthDay As Integer
@@ -101,8 +101,8 @@ Module Module29
 		Call Rs01.Open(SQL, dbCon01, ADODB.CursorTypeEnum.adOpenKeyset, ADODB.LockTypeEnum.adLockOptimistic)
 		
 		Do Until Rs01.EOF = True
-			i = Rs01.Fields("Year").Value & Rs01.Fields("MonthDay").Value
-			If i <= workYearMonthDay Then
+			kaisaiYearMonthDay = Rs01.Fields("Year").Value & Rs01.Fields("MonthDay").Value
+			If kaisaiYearMonthDay <= workYearMonthDay Then
 				Year = Rs01.Fields("Year").Value
 				MonthDay = Rs01.Fields("MonthDay").Value
 				Exit Do

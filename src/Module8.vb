@@ -50,7 +50,7 @@ Error_hurd:
     ' 出 力 : なし
     ' 機 能 :　インターネットから読込んだデータを分析する
     '==================================================================================================================================
-    Private Sub convertUma(ByVal tempNo As Integer)
+    Private Sub convertUma(ByVal tarNo As Integer)
         Dim main_hole As Integer
         Dim main_end As Integer
         Dim main_hole_prev As Integer
@@ -95,12 +95,12 @@ Error_hurd:
             strSk = Mid(strMotoTxt(title_h + i, 0), main_hole + Len(main_label), 8)
             strSk = Mid(strSk, 1, 4) & "/" & Mid(strSk, 5, 2) & "/" & Mid(strSk, 7, 2)
 
-            U_date(tempNo, i + 1) = CDate(strSk)
+            U_date(tarNo, i + 1) = CDate(strSk)
 
             ' title_s is the column that holds the date text, and every later column is an offset
             ' from it. If no match is found, title_s keeps its value from the previous row.
             For k = 1 To 5
-                If Format(U_date(tempNo, i + 1), "yyyy/MM/dd") = strMotoTxt(title_h + i, k) Then
+                If Format(U_date(tarNo, i + 1), "yyyy/MM/dd") = strMotoTxt(title_h + i, k) Then
                     title_s = k
                     Exit For
                 End If
@@ -109,35 +109,35 @@ Error_hurd:
             strSk = strMotoTxt(title_h + i, title_s + 1)
             ' A leading digit yields "Ｊ" plus characters 2–3. Module10 tests this prefix to choose
             ' sin_kyu and the deduction.
-            If IsNumeric(Mid(strSk, 1, 1)) = True Then U_zyo(tempNo, i + 1) = "Ｊ" & Mid(strSk, 2, 2) Else U_zyo(tempNo, i + 1) = Mid(strSk, 1, 2)
+            If IsNumeric(Mid(strSk, 1, 1)) = True Then U_zyo(tarNo, i + 1) = "Ｊ" & Mid(strSk, 2, 2) Else U_zyo(tarNo, i + 1) = Mid(strSk, 1, 2)
 
             strSk = strMotoTxt(title_h + i, title_s + 3)
             ' Cells whose first character is not a digit leave the field unchanged.
-            If IsNumeric(Mid(strSk, 1, 1)) = True Then U_rno(tempNo, i + 1) = CInt(strSk)
+            If IsNumeric(Mid(strSk, 1, 1)) = True Then U_rno(tarNo, i + 1) = CInt(strSk)
 
-            U_rname(tempNo, i + 1) = strMotoTxt(title_h + i, title_s + 4)
+            U_rname(tarNo, i + 1) = strMotoTxt(title_h + i, title_s + 4)
 
             strSk = strMotoTxt(title_h + i, title_s + 6)
-            If IsNumeric(Mid(strSk, 1, 1)) = True Then U_tousuu(tempNo, i + 1) = CInt(strSk)
+            If IsNumeric(Mid(strSk, 1, 1)) = True Then U_tousuu(tarNo, i + 1) = CInt(strSk)
 
             strSk = strMotoTxt(title_h + i, title_s + 7)
-            If IsNumeric(Mid(strSk, 1, 1)) = True Then U_waku(tempNo, i + 1) = CInt(strSk)
+            If IsNumeric(Mid(strSk, 1, 1)) = True Then U_waku(tarNo, i + 1) = CInt(strSk)
 
             strSk = strMotoTxt(title_h + i, title_s + 8)
-            If IsNumeric(Mid(strSk, 1, 1)) = True Then U_no02(tempNo, i + 1) = CInt(strSk)
+            If IsNumeric(Mid(strSk, 1, 1)) = True Then U_no02(tarNo, i + 1) = CInt(strSk)
 
             strSk = strMotoTxt(title_h + i, title_s + 10)
-            If IsNumeric(Mid(strSk, 1, 1)) = True Then U_ninki(tempNo, i + 1) = CInt(strSk)
+            If IsNumeric(Mid(strSk, 1, 1)) = True Then U_ninki(tarNo, i + 1) = CInt(strSk)
 
             strSk = strMotoTxt(title_h + i, title_s + 11)
             ' The whole cell is tested here, so non-numeric finishing marks leave U_cyaku
             ' unchanged.
-            If IsNumeric(strSk) = True Then U_cyaku(tempNo, i + 1) = CInt(strSk)
+            If IsNumeric(strSk) = True Then U_cyaku(tarNo, i + 1) = CInt(strSk)
 
-            U_kisyu(tempNo, i + 1) = Mid(strMotoTxt(title_h + i, title_s + 12), 1, 3)
+            U_kisyu(tarNo, i + 1) = Mid(strMotoTxt(title_h + i, title_s + 12), 1, 3)
 
             strSk = strMotoTxt(title_h + i, title_s + 13)
-            If IsNumeric(Mid(strSk, 1, 1)) = True Then U_hutan(tempNo, i + 1) = CSng(strSk)
+            If IsNumeric(Mid(strSk, 1, 1)) = True Then U_hutan(tarNo, i + 1) = CSng(strSk)
 
             strSk = strMotoTxt(title_h + i, title_s + 14)
 
@@ -145,17 +145,17 @@ Error_hurd:
             ' Any other first character leaves the value unchanged.
             Select Case Mid(strSk, 1, 1)
                 Case "ダ"
-                    U_siba(tempNo, i + 1) = 0
+                    U_siba(tarNo, i + 1) = 0
                 Case "芝"
-                    U_siba(tempNo, i + 1) = 1
+                    U_siba(tarNo, i + 1) = 1
             End Select
 
             strSk = strMotoTxt(title_h + i, title_s + 14)
             ' The distance starts at character 2, so "芝1600" gives 1600.
-            If IsNumeric(Mid(strSk, 2, 1)) = True Then U_kyori(tempNo, i + 1) = CInt(Mid(strSk, 2, 4))
+            If IsNumeric(Mid(strSk, 2, 1)) = True Then U_kyori(tarNo, i + 1) = CInt(Mid(strSk, 2, 4))
 
             strSk = strMotoTxt(title_h + i, title_s + 15)
-            U_baba(tempNo, i + 1) = F_Convert_baba(strSk)
+            U_baba(tarNo, i + 1) = F_Convert_baba(strSk)
 
             strSk = strMotoTxt(title_h + i, title_s + 17)
 
@@ -166,19 +166,19 @@ Error_hurd:
                 main_end_prev = InStr(main_hole_prev + 1, strSk, ".")
                 If main_end_prev > 0 Then
                     ' "1:34.5" gives 1 * 60 + 34 + 5 / 10 = 94.5 seconds.
-                    U_time(tempNo, i + 1) = CSng((CInt(Mid(strSk, 1, main_hole_prev - 1)) * 60 + CInt(Mid(strSk, main_hole_prev + 1, main_end_prev - main_hole_prev))) + CInt(Mid(strSk, main_end_prev + 1, 5)) / 10)
+                    U_time(tarNo, i + 1) = CSng((CInt(Mid(strSk, 1, main_hole_prev - 1)) * 60 + CInt(Mid(strSk, main_hole_prev + 1, main_end_prev - main_hole_prev))) + CInt(Mid(strSk, main_end_prev + 1, 5)) / 10)
                 ElseIf IsNumeric(Mid(strSk, main_hole_prev + 1, 5)) = True Then
-                    U_time(tempNo, i + 1) = CSng(CInt(Mid(strSk, 1, main_hole_prev - 1)) + CInt(Mid(strSk, main_hole_prev + 1, 5)) / 10)
+                    U_time(tarNo, i + 1) = CSng(CInt(Mid(strSk, 1, main_hole_prev - 1)) + CInt(Mid(strSk, main_hole_prev + 1, 5)) / 10)
                 Else
-                    U_time(tempNo, i + 1) = 0
+                    U_time(tarNo, i + 1) = 0
                 End If
             Else
                 ' A time of 0 makes calSpSisuu skip the time index for this race.
-                U_time(tempNo, i + 1) = 0
+                U_time(tarNo, i + 1) = 0
             End If
 
             strSk = strMotoTxt(title_h + i, title_s + 18)
-            If IsNumeric(strSk) = True Then U_cyakusa(tempNo, i + 1) = CSng(strSk)
+            If IsNumeric(strSk) = True Then U_cyakusa(tarNo, i + 1) = CSng(strSk)
 
             strSk = strMotoTxt(title_h + i, title_s + 20)
             main_hole = 1
@@ -187,23 +187,23 @@ Error_hurd:
                 main_end = InStr(main_hole, strSk, "-")
                 If main_end = 0 Then
                     If IsNumeric(Mid(strSk, main_hole, 2)) = True Then
-                        U_tuka(tempNo, k, i + 1) = CInt(Mid(strSk, main_hole, 4))
+                        U_tuka(tarNo, k, i + 1) = CInt(Mid(strSk, main_hole, 4))
                     End If
                     Exit For
                 Else
                     If IsNumeric(Mid(strSk, main_hole, main_end - main_hole)) = True Then
-                        U_tuka(tempNo, k, i + 1) = CInt(Mid(strSk, main_hole, main_end - main_hole))
+                        U_tuka(tarNo, k, i + 1) = CInt(Mid(strSk, main_hole, main_end - main_hole))
                         main_hole = main_end + 1
                     End If
                 End If
             Next k
 
             strSk = strMotoTxt(title_h + i, title_s + 22)
-            If IsNumeric(strSk) = True Then U_3f(tempNo, i + 1) = CSng(strSk)
+            If IsNumeric(strSk) = True Then U_3f(tarNo, i + 1) = CSng(strSk)
 
             strSk = strMotoTxt(title_h + i, title_s + 23)
             ' "480(+4)" gives 480.
-            If IsNumeric(Mid(strSk, 1, 3)) = True Then U_taizyu(tempNo, i + 1) = CInt(Mid(strSk, 1, 3))
+            If IsNumeric(Mid(strSk, 1, 3)) = True Then U_taizyu(tarNo, i + 1) = CInt(Mid(strSk, 1, 3))
 
         Next i
 
