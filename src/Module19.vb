@@ -19,14 +19,14 @@ Module Module19
 
         Dim indexA4 As Drawing.Printing.PaperKind = Drawing.Printing.PaperKind.A4
 
-        Dim flag As Boolean = False
+        Dim foundA4 As Boolean = False
 
         ' If several A4 entries exist the last one wins. With none, the printer's default size
         ' stays.
         For Each ps In pd.PrinterSettings.PaperSizes
             If ps.Kind = indexA4 Then
                 pd.DefaultPageSettings.PaperSize = ps
-                flag = True
+                foundA4 = True
             End If
         Next
 
@@ -47,13 +47,11 @@ Module Module19
     End Sub
     Private Sub pd_PrintPage(ByVal sender As Object, ByVal e As Drawing.Printing.PrintPageEventArgs)
 
-        Dim xWidth As Integer = 10
+        Dim heightTitle As Integer = 10
 
         Dim PrintFont1 As Font = New Font("MS UI Gothic", 6)
 
         Dim writei As Integer
-
-        Dim objImage As Image
 
         Dim targetImageX As Integer
         Dim targetImageY As Integer
@@ -83,29 +81,27 @@ Module Module19
 
             drawGraph(j)
 
-            ' xWidth is a drop of 10 hundredths of an inch below the header. Runner 6 lands in
+            ' heightTitle is a drop of 10 hundredths of an inch below the header. Runner 6 lands in
             ' column 2, row 2, and runner 17 in column 1, row 5.
             Select Case j
                 Case 1, 2, 3, 4
                     xwidth2 = e.MarginBounds.Left + targetImageX * (j - 1)
-                    yheight2 = e.MarginBounds.Top + xWidth
+                    yheight2 = e.MarginBounds.Top + heightTitle
                 Case 5, 6, 7, 8
                     xwidth2 = e.MarginBounds.Left + targetImageX * (j - 5)
-                    yheight2 = e.MarginBounds.Top + targetImageY * 1 + xWidth
+                    yheight2 = e.MarginBounds.Top + targetImageY * 1 + heightTitle
                 Case 9, 10, 11, 12
                     xwidth2 = e.MarginBounds.Left + targetImageX * (j - 9)
-                    yheight2 = e.MarginBounds.Top + targetImageY * 2 + xWidth
+                    yheight2 = e.MarginBounds.Top + targetImageY * 2 + heightTitle
                 Case 13, 14, 15, 16
                     xwidth2 = e.MarginBounds.Left + targetImageX * (j - 13)
-                    yheight2 = e.MarginBounds.Top + targetImageY * 3 + xWidth
+                    yheight2 = e.MarginBounds.Top + targetImageY * 3 + heightTitle
                 Case 17, 18
                     xwidth2 = e.MarginBounds.Left + targetImageX * (j - 17)
-                    yheight2 = e.MarginBounds.Top + targetImageY * 4 + xWidth
+                    yheight2 = e.MarginBounds.Top + targetImageY * 4 + heightTitle
             End Select
 
-            objImage = frm00Main.Picture1.Image
-
-            e.Graphics.DrawImage(objImage, xwidth2, yheight2, targetImageX, targetImageY)
+            e.Graphics.DrawImage(frm00Main.Picture1.Image, xwidth2, yheight2, targetImageX, targetImageY)
 
         Next
 

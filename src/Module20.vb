@@ -22,12 +22,12 @@ Module Module20
 
         Dim indexA4 As Drawing.Printing.PaperKind = Drawing.Printing.PaperKind.A4
 
-        Dim flag As Boolean = False
+        Dim foundA4 As Boolean = False
 
         For Each ps In pd.PrinterSettings.PaperSizes
             If ps.Kind = indexA4 Then
                 pd.DefaultPageSettings.PaperSize = ps
-                flag = True
+                foundA4 = True
             End If
         Next
 
@@ -49,16 +49,12 @@ Module Module20
     End Sub
     Private Sub pd_PrintPage(ByVal sender As Object, ByVal e As Drawing.Printing.PrintPageEventArgs)
 
-        Dim objImage As Image
-
         Dim xwidth2 As Integer = e.MarginBounds.Left
         Dim yheight2 As Integer = e.MarginBounds.Top
 
 
-        objImage = frm00Main.Picture3.Image
-
         ' The sheet is stretched to fill the margin area, so its aspect ratio is not kept.
-        e.Graphics.DrawImage(objImage, e.MarginBounds)
+        e.Graphics.DrawImage(frm00Main.Picture3.Image, e.MarginBounds)
 
         e.HasMorePages = False
 

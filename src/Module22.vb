@@ -183,10 +183,9 @@ Module Module22
 
         'PDF印刷用描画
         Call drawPrintBacyuPicture()
-        Dim temp As String = jpegFileName
         With frm00Main.Picture3
             If .Image IsNot Nothing Then
-                .Image.Save(Replace(temp, "\", "/"), System.Drawing.Imaging.ImageFormat.Jpeg)
+                .Image.Save(Replace(jpegFileName, "\", "/"), System.Drawing.Imaging.ImageFormat.Jpeg)
             End If
             ' Disposing after the save frees the bitmap. Clearing the reference stops the
             ' PictureBox from painting a disposed image.
@@ -206,10 +205,9 @@ Module Module22
 
         'PDF印刷用描画
         Call drawAllGraph()
-        Dim temp As String = jpegFileName
         With frm00Main.PictureGraphAll
             If .Image IsNot Nothing Then
-                .Image.Save(Replace(temp, "\", "/"), System.Drawing.Imaging.ImageFormat.Jpeg)
+                .Image.Save(Replace(jpegFileName, "\", "/"), System.Drawing.Imaging.ImageFormat.Jpeg)
             End If
             If .Image IsNot Nothing Then
                 '表示されているイメージを破棄する
