@@ -22,14 +22,14 @@ Module Module1
             strHtml = FunWebRead(sUrl, strEncode)
             If strHtml = "err" Or strHtml = "" Then
             Else
-                GoTo Retry
+                GoTo ReadOk
             End If
             LonCount = LonCount + 1
         Loop Until LonCount > LonReTry
         FunWebReadHtml = False
         GoTo HtmlChange
 
-Retry:
+ReadOk:
         FunWebReadHtml = True
 HtmlChange:
         Call subHtmlChange() 'Web読み込み後変更処理
@@ -42,9 +42,7 @@ HtmlChange:
 
         Dim wc As New System.Net.WebClient
         wc.Encoding = System.Text.Encoding.GetEncoding(strEncode)
-        Dim html As String = wc.DownloadString(sUrl)
-
-        FunWebRead = html
+        FunWebRead = wc.DownloadString(sUrl)
 
         wc.Dispose()
 
@@ -62,7 +60,6 @@ err1:
         Dim MaxLineSu As Integer
         Dim bchar As Integer
 
-        Dim tmpTxt As String
         Dim StartPoint As Integer
 
         MaxLineSu = 600
@@ -146,8 +143,7 @@ err1:
         For k = 1 To MaxLineSu
             For L = 1 To 60
                 If Not IsNothing(strMotoTxt(k, L)) Then
-                    tmpTxt = strMotoTxt(k, L).Trim()
-                    strMotoTxt(k, L) = tmpTxt
+                    strMotoTxt(k, L) = strMotoTxt(k, L).Trim()
                 End If
             Next L
         Next k

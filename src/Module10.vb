@@ -42,7 +42,7 @@ Module Module10
     Private Sub calSpSisuu()
 
         Dim i, j As Integer
-        Dim tempSingle, tempHosei As Single
+        Dim hutanSa, tempHosei As Single
         Dim RoundSA As Long
 
         ' Fixed offset added to both the time index and the 3F index.
@@ -54,7 +54,7 @@ Module Module10
                 If U_time(i, j) > 0 And U_AveTime(i, j) > 0 Then
                     ' Each kg above 55 adds kyori/1500 points, so 57 kg over 1800 m adds 2 * 1800
                     ' / 1500 = 2.4.
-                    tempSingle = U_hutan(i, j) - 55
+                    hutanSa = U_hutan(i, j) - 55
 
                     ' The "Ｊ" prefix is set in convertUma when the venue cell starts with a digit.
                     ' Those races get no deduction and all others lose 15.6.
@@ -67,7 +67,7 @@ Module Module10
                     ' The time gap is scaled to 1500 m. With AveTime 112.0, time 111.0, kyori 1800
                     ' and babasa 0, this gives (1 / 1800 * 1500) * 10 + 50 = 58.33.
                     U_sisuu(i, j) = ((U_AveTime(i, j) - U_time(i, j)) / U_kyori(i, j) * 1500 + U_babasa(i, j)) * 10 + 50
-                    U_sisuu(i, j) = U_sisuu(i, j) + RoundSA + tempSingle * U_kyori(i, j) / 1500
+                    U_sisuu(i, j) = U_sisuu(i, j) + RoundSA + hutanSa * U_kyori(i, j) / 1500
 
                     ' Above 60 the deduction grows with the index, so an index of 80 loses 15.6 *
                     ' 80 / 50 = 24.96.
@@ -78,13 +78,13 @@ Module Module10
 
                 '上がり3ハロン
                 If U_3f(i, j) > 0 And U_AveTime(i, j) > 0 Then
-                    tempSingle = U_hutan(i, j) - 55
+                    hutanSa = U_hutan(i, j) - 55
 
                     ' AveTime * 600 / kyori spreads the standard time over the last 600 m. With
                     ' AveTime 108, kyori 1800 and 3f 35.0, that is 36.0 - 35.0 = 1.0, giving 1.0 /
                     ' 1800 * 1500 * 10 + 40 = 48.33.
                     U_sisuu3f(i, j) = ((U_AveTime(i, j) * 600 / U_kyori(i, j) - U_3f(i, j)) / U_kyori(i, j) * 1500 + U_babasa(i, j) * 0.4) * 10 + 40
-                    U_sisuu3f(i, j) = U_sisuu3f(i, j) + RoundSA + tempSingle * U_kyori(i, j) / 1500
+                    U_sisuu3f(i, j) = U_sisuu3f(i, j) + RoundSA + hutanSa * U_kyori(i, j) / 1500
 
                     ' The deduction is taken afresh, as in the time block above, and then scaled by
                     ' this index.

@@ -357,7 +357,6 @@ Module Module11
     End Sub
     Private Sub calAnaSisuu(ByVal tarNo As Integer)
         Dim i As Integer
-        Dim userPrCounter As Single
         Dim jisuu As Single
         '適性評価の重みづけ
         tekiseiOmomi(1) = 1 ''距離
@@ -377,8 +376,7 @@ Module Module11
             anaSisuu(tarNo) = spMax(tarNo, 0)
         End If
         If anaSisuu(tarNo) < spMax02(tarNo, 0) Then
-            userPrCounter = spMax02(tarNo, 1)
-            If userPrCounter > 5 Then
+            If spMax02(tarNo, 1) > 5 Then
                 anaSisuu(tarNo) = spMax02(tarNo, 0) * 0.1 + anaSisuu(tarNo) * 0.9
             Else
                 anaSisuu(tarNo) = spMax02(tarNo, 0) * 0.05 + anaSisuu(tarNo) * 0.95
@@ -615,15 +613,15 @@ err_syori:
         MsgBox("指数の判定エラー(err-CB11)")
     End Sub
     Private Sub cal_anaTaisen(ByVal tarNo As Integer)
-        Dim i As Integer, i2 As Integer, a As System.DateTime
+        Dim i As Integer, i2 As Integer, tarDate As System.DateTime
         Dim rno As Integer, i3 As Integer
         If booKanri = False Then
             On Error GoTo err_syori
         End If
 
-        a = R_date.AddDays(tarKikan * -1)
+        tarDate = R_date.AddDays(tarKikan * -1)
         For i = 1 To lngMaxRireki
-            If Not U_sisuu(tarNo, i) = 0 And U_date(tarNo, i) > a Then
+            If Not U_sisuu(tarNo, i) = 0 And U_date(tarNo, i) > tarDate Then
                 For rno = 1 To R_tousuu
                     If tarNo = rno Then GoTo Line_rnoNext
                     For i2 = 1 To lngMaxRireki

@@ -589,9 +589,9 @@ journalError:
 
     Private Function selKikan(ByVal tarNo As Long, ByVal RirekiNo As Long, ByVal tarWord As String) As Boolean
         If booKanri = False Then On Error GoTo journalError
-        Dim dblDateDiff As Integer
+        Dim intDateDiff As Integer
 
-        dblDateDiff = DateDiff(DateInterval.Day, U_date(tarNo, RirekiNo), R_date)
+        intDateDiff = DateDiff(DateInterval.Day, U_date(tarNo, RirekiNo), R_date)
 
         Select Case tarWord
             Case "全期間"
@@ -624,15 +624,12 @@ journalError:
     Private Function selZyo(ByVal tarNo As Long, ByVal RirekiNo As Long, ByVal tarWord As String) As Boolean
         If booKanri = False Then On Error GoTo journalError
 
-        Dim tarZyo As String
-        tarZyo = R_zyo
-
         Select Case tarWord
             Case "全場"
                 Return True
             ' This is checked after 全場 and before the fixed groups. The current track's own name
             ' therefore selects the exact-track match.
-            Case tarZyo
+            Case R_zyo
                 Select Case U_zyo(tarNo, RirekiNo)
                     Case R_zyo
                         Return True

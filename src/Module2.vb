@@ -182,7 +182,6 @@ Module Module2
         ' U_hahachichi, U_banusi, U_bokuzyo, U_kyusya, U_chigai, U_sizyo, U_naiko, U_RaceCount and
         ' U_file are not sized by this routine, and they keep whatever size and contents they had.
         ReDim U_date(Tousuu, Rireki)
-        ReDim U_date(Tousuu, Rireki)
         ReDim U_zyo(Tousuu, Rireki)
         ReDim U_zyoCode(Tousuu, Rireki)
         ReDim U_rno(Tousuu, Rireki)

@@ -235,11 +235,11 @@ Module Module25
                 ' When booKanri is set, option 1 (normal data) is requested with its own data
                 ' spec, and otherwise option 2 (this week's data) is requested.
                 dataspec = "TOKURACEDIFFYSCH"
-                option_ = CStr(1)    ' 1:通常データ・2:今週データ
+                option_ = 1    ' 1:通常データ・2:今週データ
             Else
                 '直前データを取る
                 dataspec = "TOKURACETCOVRCOV"
-                option_ = CStr(2)    ' 1:通常データ・2:今週データ
+                option_ = 2    ' 1:通常データ・2:今週データ
             End If
 
             objIni = New cIni(F_appPath() + "\Jra.ini")
@@ -364,7 +364,7 @@ Module Module25
 
             DataSpec = "RACE"
             fromtime = "00000000000000"
-            option_ = CStr(2)    ' 1:通常データ・2:今週データ
+            option_ = 2    ' 1:通常データ・2:今週データ
 
             ' This always reads from the fixed start time and does not save a key, so the ini file
             ' is left unchanged.

@@ -16,9 +16,7 @@ Module Module30
             Dim enc As System.Text.Encoding = System.Text.Encoding.UTF8
             'WebRequestの作成
             Dim webreq As HttpWebRequest = DirectCast(WebRequest.Create(url), HttpWebRequest)
-            Dim strMe As String = "Mozilla/4.0 (compatible; MSIE 6.0; Windows XP)"
-
-            webreq.UserAgent = strMe
+            webreq.UserAgent = "Mozilla/4.0 (compatible; MSIE 6.0; Windows XP)"
 
             'サーバーからの応答を受信するためのWebResponseを取得
             Dim webres As WebResponse = webreq.GetResponse()

@@ -16,7 +16,7 @@ Module Module33
         Dim outFileName As String
         Dim outFileNameFULLPATH As String
         Dim FooBukidasi As String
-        Dim intMax As String
+        Dim strFirstFile As String
 
 
         frm02Kanri.cmbInstaHyodai.Text = "表題無し"
@@ -33,8 +33,8 @@ Module Module33
         ' Dir returns the first matching file name or an empty string, so the folder is emptied
         ' only when it holds a file; files of an earlier race, such as a second graph page, then
         ' don't sit beside this race's images.
-        intMax = Dir(F_kanriDrive() & "\VB\JraSpAnalyzerGOLD\認証\PDF\出力\*.*")
-        If Len(intMax) > 1 Then
+        strFirstFile = Dir(F_kanriDrive() & "\VB\JraSpAnalyzerGOLD\認証\PDF\出力\*.*")
+        If Len(strFirstFile) > 1 Then
             Kill(F_kanriDrive() & "\VB\JraSpAnalyzerGOLD\認証\PDF\出力\*.*")
         End If
 
@@ -219,7 +219,6 @@ Module Module33
             Loop
         End Using
         'Twitter
-        strAll = strAll
 
         strAll = Replace(strAll, "keibazyo", R_zyo, 1, -1)       'keibazyo
         strAll = Replace(strAll, "Racename", frm02Kanri.txtInstHyoudai.Text, 1, -1)
@@ -447,7 +446,6 @@ Module Module33
 
         'JraTwitterMoto.txtを丸写しして都][合のいい部分をreplace
 
-        strAll = strAll
 
         For i = 1 To 4
 
@@ -536,7 +534,6 @@ Module Module33
 
         'JraTwitterMoto.txtを丸写しして都][合のいい部分をreplace
 
-        strAll = strAll
 
         For i = 1 To 4
             strAll = Replace(strAll, "zyoUma" & i, sirusi(UnoRank(i)) & UnoRank(i) & "番" & U_name(UnoRank(i)), 1, -1)       '
@@ -678,7 +675,6 @@ Module Module33
 
         'JraTwitterMoto.txtを丸写しして都][合のいい部分をreplace
 
-        strAll = strAll
 
         For i = 1 To 4
 
@@ -720,7 +716,6 @@ Module Module33
 
         'JraTwitterMoto.txtを丸写しして都][合のいい部分をreplace
 
-        strAll = strAll
 
         For i = 1 To 4
 

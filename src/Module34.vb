@@ -289,7 +289,7 @@ Module Module34
         Dim K3, K4, K5, K6 As String
         Dim kikanW As Single
 
-        Dim kyoriDiff As Double
+        Dim kyori100 As Double
         Dim sibaHantei As Single
         Dim kaisu As Integer
 
@@ -343,13 +343,13 @@ Module Module34
                         End Select
                     End If
 
-                    kyoriDiff = Math.Round(U_kyori(tarNo, i) / 100)
+                    kyori100 = Math.Round(U_kyori(tarNo, i) / 100)
 
-                    If kyoriDiff = Math.Round(R_kyori / 100) Then
+                    If kyori100 = Math.Round(R_kyori / 100) Then
                         kaisu = kaisu + 10
-                    ElseIf kyoriDiff = Math.Round(R_kyori / 100) - 1 Or kyoriDiff = Math.Round(R_kyori / 100) + 1 Then
+                    ElseIf kyori100 = Math.Round(R_kyori / 100) - 1 Or kyori100 = Math.Round(R_kyori / 100) + 1 Then
                         kaisu = kaisu + 5
-                    ElseIf kyoriDiff = Math.Round(R_kyori / 100) - 2 Or kyoriDiff = Math.Round(R_kyori / 100) + 2 Then
+                    ElseIf kyori100 = Math.Round(R_kyori / 100) - 2 Or kyori100 = Math.Round(R_kyori / 100) + 2 Then
                         kaisu = kaisu + 2
                     Else
                         kaisu = kaisu + 1
@@ -376,13 +376,13 @@ Module Module34
                         End Select
                     End If
 
-                    kyoriDiff = Math.Round(U_kyori(tarNo, i) / 100)
+                    kyori100 = Math.Round(U_kyori(tarNo, i) / 100)
 
-                    If kyoriDiff = Math.Round(R_kyori / 100) Then
+                    If kyori100 = Math.Round(R_kyori / 100) Then
                         kaisu = kaisu + 2
-                    ElseIf kyoriDiff = Math.Round(R_kyori / 100) - 1 Or kyoriDiff = Math.Round(R_kyori / 100) + 1 Then
+                    ElseIf kyori100 = Math.Round(R_kyori / 100) - 1 Or kyori100 = Math.Round(R_kyori / 100) + 1 Then
                         kaisu = kaisu + 2
-                    ElseIf kyoriDiff = Math.Round(R_kyori / 100) - 2 Or kyoriDiff = Math.Round(R_kyori / 100) + 2 Then
+                    ElseIf kyori100 = Math.Round(R_kyori / 100) - 2 Or kyori100 = Math.Round(R_kyori / 100) + 2 Then
                         kaisu = kaisu + 1
                     Else
                         kaisu = kaisu + 1
@@ -915,9 +915,8 @@ defErr:
 
     Private Sub calBaseSisuu()
 
-        ' This local Date hides the module-level tarKikan of 390 days, so the window here is 180
-        ' days.
-        Dim tarKikan As Date
+        ' The window here is 180 days.
+        Dim tarDate As Date
         Dim i As Long
         Dim j As Long
         Dim max As Long
@@ -926,7 +925,7 @@ defErr:
 
         Dim sisuuMax As Single
 
-        tarKikan = R_date.AddDays(-180)
+        tarDate = R_date.AddDays(-180)
 
         ' Unlike the other routines, this one traps errors whatever booKanri holds.
         On Error GoTo defErr
@@ -938,7 +937,7 @@ defErr:
         For U_no = 1 To R_tousuu
             For i = 0 To lngMaxRireki
                 If U_sisuu(U_no, i) <> 0 And _
-                    U_date(U_no, i) > tarKikan Then
+                    U_date(U_no, i) > tarDate Then
                     sisuuKazu = sisuuKazu + 1
                 End If
             Next
@@ -950,7 +949,7 @@ defErr:
         For U_no = 1 To R_tousuu
             For i = 0 To lngMaxRireki
                 If U_sisuu(U_no, i) <> 0 And _
-                    U_date(U_no, i) > tarKikan Then
+                    U_date(U_no, i) > tarDate Then
                     sisuuAll(sisuuKazu) = U_sisuu(U_no, i)
                     sisuuKazu = sisuuKazu + 1
                 End If

@@ -1,7 +1,7 @@
 Module Module35
 
     '全ての出馬データをwebへの公開データとして出力する
-    Public Sub drawKobetuGraph(ByVal writeFileName As String)
+    Public Sub drawKobetuGraph(ByVal writeFolderName As String)
         ' Each chart is drawn into Picture1 and saved before the next runner replaces it, so
         ' drawGraph(j) must run first. A runner whose image is Nothing gets no file.
         For j As Integer = 1 To R_tousuu
@@ -10,7 +10,7 @@ Module Module35
                 If .Image IsNot Nothing Then
                     ' This name must match the img src built in WebOutMoble. For example, race 5,
                     ' runner 3 gives graphJ, then the course code, then "0503.jpg".
-                    .Image.Save(Replace(writeFileName + "\graphJ" & F_convertZyoJRA(R_zyo) & Format(R_no, "00") & Format(j, "00") & ".jpg", "\", "/"), System.Drawing.Imaging.ImageFormat.Jpeg)
+                    .Image.Save(Replace(writeFolderName + "\graphJ" & F_convertZyoJRA(R_zyo) & Format(R_no, "00") & Format(j, "00") & ".jpg", "\", "/"), System.Drawing.Imaging.ImageFormat.Jpeg)
                 End If
             End With
         Next
@@ -22,8 +22,8 @@ Module Module35
 
         ' The drive is F_kanriDrive(). Output goes to a yyMMdd folder per race date,
         ' which must already exist because StreamWriter does not create folders.
-        Dim writeFileName As String = F_kanriDrive() & "\VB\JraSpAnalyzerGOLD\認証\" & Format(R_date, "yyMMdd") & "\SP\"
-        Dim readFileName As String = F_kanriDrive() & "\VB\JraSpAnalyzerGOLD\認証\WebMoto\"
+        Dim writeFolderName As String = F_kanriDrive() & "\VB\JraSpAnalyzerGOLD\認証\" & Format(R_date, "yyMMdd") & "\SP\"
+        Dim readFolderName As String = F_kanriDrive() & "\VB\JraSpAnalyzerGOLD\認証\WebMoto\"
 
         Dim webAll As String
 
@@ -34,7 +34,7 @@ Module Module35
 
         Dim umaUpperSheet As String
 
-        Using sr = New System.IO.StreamReader(readFileName + "MobileRace01.txt", System.Text.Encoding.Default)
+        Using sr = New System.IO.StreamReader(readFolderName + "MobileRace01.txt", System.Text.Encoding.Default)
             While Not sr.EndOfStream
                 Dim buff As String = sr.ReadLine()
                 ' Each line is prefixed with a line break, so the text starts with an empty line.
@@ -42,7 +42,6 @@ Module Module35
             End While
         End Using
 
-        webAll = webAll
 
         webAll = Replace(webAll, "zyo01", F_nagoyaName(R_zyo))
         webAll = Replace(webAll, "Rdate", Format(R_date, "M月d日"))
@@ -54,7 +53,7 @@ Module Module35
 
         'レース条件表示
 
-        Using sr = New System.IO.StreamReader(readFileName + "MobileRace02.txt", System.Text.Encoding.Default)
+        Using sr = New System.IO.StreamReader(readFolderName + "MobileRace02.txt", System.Text.Encoding.Default)
             webTemp = ""
             While Not sr.EndOfStream
                 Dim buff As String = ""
@@ -167,7 +166,7 @@ Module Module35
 
         '出走表
 
-        Using sr = New System.IO.StreamReader(readFileName + "MobileRace03.txt", System.Text.Encoding.Default)
+        Using sr = New System.IO.StreamReader(readFolderName + "MobileRace03.txt", System.Text.Encoding.Default)
             webTemp = ""
             While Not sr.EndOfStream
                 Dim buff As String = ""
@@ -193,7 +192,7 @@ Module Module35
 
         'グラフ追加
 
-        Using sr = New System.IO.StreamReader(readFileName + "MobileRace04.txt", System.Text.Encoding.Default)
+        Using sr = New System.IO.StreamReader(readFolderName + "MobileRace04.txt", System.Text.Encoding.Default)
             webTemp = ""
             While Not sr.EndOfStream
                 Dim buff As String = ""
@@ -207,7 +206,7 @@ Module Module35
 
         ' False overwrites an existing file. The page is written as UTF-8, while the templates are
         ' read in the system ANSI code page.
-        sw = New System.IO.StreamWriter(writeFileName + "J" & F_convertZyoJRA(R_zyo) & "_" & Format(R_date, "MMdd") & "-" & Format(R_no, "00") & "R.html", False, System.Text.Encoding.GetEncoding("UTF-8"))
+        sw = New System.IO.StreamWriter(writeFolderName + "J" & F_convertZyoJRA(R_zyo) & "_" & Format(R_date, "MMdd") & "-" & Format(R_no, "00") & "R.html", False, System.Text.Encoding.GetEncoding("UTF-8"))
         sw.WriteLine(webAll)
         sw.WriteLine()
         '閉じる

@@ -112,12 +112,12 @@ err_:
         ' strFileName the API searches the Windows directory, so pass a full path.
         Dim strBuf As StringBuilder = New StringBuilder(1024)
         Dim lRet As String
-        Dim strT As String
+        Dim strDefault As String
 
         'デフォルト値
-        strT = ""
+        strDefault = ""
         'INI ファイルを読む
-        lRet = GetPrivateProfileString(strAppName, strKeyName, strT, strBuf, strBuf.Capacity, strFileName)
+        lRet = GetPrivateProfileString(strAppName, strKeyName, strDefault, strBuf, strBuf.Capacity, strFileName)
 
         GetProfileDataStr = strBuf.ToString
 

@@ -31,11 +31,9 @@ Module Module6
 
     Public Sub subSetConst() 'Const
         Dim arg As String
-        Dim arr() As String
 
         arg = "札幌 函館 福島 新潟 東京 中山 中京 京都 阪神 小倉"
-        arr = arg.Split(" ")
-        strZyoName = arr
+        strZyoName = arg.Split(" ")
 
         booZyunkai = False
 
@@ -165,16 +163,16 @@ Module Module6
 
         If FunWebReadHtml("http://www.version-info.example/versionjra.html", 3, "UTF-8") = True Then
 
-            Dim tmp As String = strHtml
-            Dim tmpVer As Version
+            Dim strWebVer As String = strHtml
+            Dim webVer As Version
             Dim toolVer As Version
 
             ' Compared part by part, so that 1.3.10 is newer than 1.3.9.
-            tmp = Trim(tmp)
-            tmpVer = New Version(tmp)
+            strWebVer = Trim(strWebVer)
+            webVer = New Version(strWebVer)
             toolVer = New Version(My.Application.Info.Version.ToString(3)) 'ver1.3.6 My.Application.Info.Version.ToString
 
-            If tmpVer > toolVer Then
+            If webVer > toolVer Then
                 frm00Main.ToolStripStatusLabel2.Text = "  :新しいバージョンがあります。バージョンアップをお願いします。"
 
                 Dim dr As DialogResult

@@ -95,7 +95,7 @@ LblError:
 		
 		' MakeDate parts are joined without zero padding, so Year 2023, Month 1, Day 5 gives
 		' "202315". InsertDB builds the same form for the MakeDate column.
-		strMakeDate = CStr(mBuf.head.MakeDate.Year) & CStr(mBuf.head.MakeDate.Month) & CStr(mBuf.head.MakeDate.Day)
+		strMakeDate = mBuf.head.MakeDate.Year & mBuf.head.MakeDate.Month & mBuf.head.MakeDate.Day
 		
 		'登録
 		If Not InsertDB Then
@@ -136,7 +136,7 @@ LblError:
 		'レコードに書き込む
 		mRS.Fields("RecordSpec").Value = mBuf.head.RecordSpec
 		mRS.Fields("DataKubun").Value = mBuf.head.DataKubun
-		mRS.Fields("MakeDate").Value = CStr(mBuf.head.MakeDate.Year) & CStr(mBuf.head.MakeDate.Month) & CStr(mBuf.head.MakeDate.Day)
+		mRS.Fields("MakeDate").Value = mBuf.head.MakeDate.Year & mBuf.head.MakeDate.Month & mBuf.head.MakeDate.Day
 		
 		mRS.Fields("Year").Value = mBuf.id.Year
 		mRS.Fields("MonthDay").Value = mBuf.id.MonthDay
@@ -148,7 +148,7 @@ LblError:
 		' HappyoTime parts are also joined without padding: Month 3, Day 12, Hour 9, Minute 5
 		' gives "31295". UpdateDB matches rows on this string, so both places must build it the
 		' same way.
-		mRS.Fields("HappyoTime").Value = CStr(mBuf.HappyoTime.Month) & CStr(mBuf.HappyoTime.Day) & CStr(mBuf.HappyoTime.Hour) & CStr(mBuf.HappyoTime.Minute)
+		mRS.Fields("HappyoTime").Value = mBuf.HappyoTime.Month & mBuf.HappyoTime.Day & mBuf.HappyoTime.Hour & mBuf.HappyoTime.Minute
 		mRS.Fields("AtoKyori").Value = mBuf.CCInfoAfter.Kyori
 		mRS.Fields("AtoTruckCD").Value = mBuf.CCInfoAfter.TruckCd
 		mRS.Fields("MaeKyori").Value = mBuf.CCInfoBefore.Kyori
@@ -217,7 +217,7 @@ LblError:
 		AddParam(cmd, mBuf.id.RaceNum)
 		
 		strSQL = strSQL & SS & "HappyoTime" & SE & "=?,"
-		AddParam(cmd, CStr(mBuf.HappyoTime.Month) & CStr(mBuf.HappyoTime.Day) & CStr(mBuf.HappyoTime.Hour) & CStr(mBuf.HappyoTime.Minute))
+		AddParam(cmd, mBuf.HappyoTime.Month & mBuf.HappyoTime.Day & mBuf.HappyoTime.Hour & mBuf.HappyoTime.Minute)
 		strSQL = strSQL & SS & "AtoKyori" & SE & "=?,"
 		AddParam(cmd, mBuf.CCInfoAfter.Kyori)
 		strSQL = strSQL & SS & "AtoTruckCD" & SE & "=?,"
@@ -249,7 +249,7 @@ LblError:
 		strSQL = strSQL & " AND " & SS & "RaceNum" & SE & "=?"
 		AddParam(cmd, mBuf.id.RaceNum)
 		strSQL = strSQL & " AND " & SS & "HappyoTime" & SE & "=?"
-		AddParam(cmd, CStr(mBuf.HappyoTime.Month) & CStr(mBuf.HappyoTime.Day) & CStr(mBuf.HappyoTime.Hour) & CStr(mBuf.HappyoTime.Minute))
+		AddParam(cmd, mBuf.HappyoTime.Month & mBuf.HappyoTime.Day & mBuf.HappyoTime.Hour & mBuf.HappyoTime.Minute)
 		
 		cmd.CommandText = strSQL
 		cmd.Execute()

@@ -282,10 +282,7 @@ Public Class frm00Main
         ' relative to the graph.
         Dim posi As Point = Picture1.PointToClient(Cursor.Position)
 
-        Dim posiX As Integer = posi.X
-        Dim posiY As Integer = posi.Y
-
-        Call drawDetail(posiX, posiY)
+        Call drawDetail(posi.X, posi.Y)
 
     End Sub
 

@@ -4,7 +4,6 @@ Public Class frm05Kaisai
         Dim sKaisaiDate As Date
         Dim sPlace As String
         Dim iRaceNo As Integer
-        Dim booRet As Boolean = True
 
         ' The venue-name column and the header cells name no race: the window stays open.
         If e.RowIndex < 0 Or e.ColumnIndex < 1 Then Exit Sub
@@ -26,8 +25,7 @@ Public Class frm05Kaisai
         Select Case booJraVan
             Case False
                 Call funRaceRead(sPlace, sKaisaiDate, iRaceNo)
-            ' booRet is always True here, so this branch runs when booJraVan is True.
-            Case booRet
+            Case True
                 Call funRaceReadJRA(sPlace, sKaisaiDate, iRaceNo)
         End Select
 

@@ -90,13 +90,13 @@ Public Class PrintTests
         drawPrintBacyuPicture()
         Dim first As Bitmap = CType(f.Picture3.Image.Clone(), Bitmap)
         ' runner 2's gate number, white on the black of gate 2
-        Dim white As Boolean = False
+        Dim foundWhite As Boolean = False
         For x As Integer = 2 To 28
             For y As Integer = 162 To 285
-                If first.GetPixel(x, y).R > 200 Then white = True
+                If first.GetPixel(x, y).R > 200 Then foundWhite = True
             Next
         Next
-        Assert.True(white)
+        Assert.True(foundWhite)
 
         ' The same race once runner 3 has run again after it: its row of past runs is unchanged.
         GridTests.ShowRace(Sub()

@@ -23,8 +23,8 @@ Friend Module TestApp
         AddHandler t.Tick, Sub()
                                For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
                                    If f.Modal AndAlso f.Visible Then
-                                       Dim text = f.GetType.GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
-                                       If text IsNot Nothing Then seen.Add(CStr(text.GetValue(f)))
+                                       Dim textField = f.GetType.GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                                       If textField IsNot Nothing Then seen.Add(CStr(textField.GetValue(f)))
                                        ' a window no answer was given for is cancelled, so that the test fails instead of hanging
                                        Dim answer As Object = If(queue.Count > 0, queue.Dequeue(), DialogResult.Cancel)
                                        If TypeOf answer Is String Then
