@@ -163,13 +163,11 @@ Module Module6
 
         If FunWebReadHtml("http://www.version-info.example/versionjra.html", 3, "UTF-8") = True Then
 
-            Dim strWebVer As String = strHtml
             Dim webVer As Version
             Dim toolVer As Version
 
             ' Compared part by part, so that 1.3.10 is newer than 1.3.9.
-            strWebVer = Trim(strWebVer)
-            webVer = New Version(strWebVer)
+            webVer = New Version(Trim(strHtml))
             toolVer = New Version(My.Application.Info.Version.ToString(3)) 'ver1.3.6 My.Application.Info.Version.ToString
 
             If webVer > toolVer Then

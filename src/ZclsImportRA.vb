@@ -8,13 +8,8 @@ Friend Class ZclsImportRA
 
     '初期化
     Public Sub New()
-        On Error GoTo ErrorExit
         mRS = New ADODB.Recordset
         mRS.Open("SELECT * FROM RACE", gCon, ADODB.CursorTypeEnum.adOpenForwardOnly, ADODB.LockTypeEnum.adLockPessimistic, -1)
-ExitPoint:
-        Exit Sub
-ErrorExit:
-        Err.Raise(Err.Number, Err.Source, Err.Description)
     End Sub
 
     'レコードをセットして書き込む

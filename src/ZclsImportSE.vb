@@ -9,13 +9,8 @@ Friend Class ZclsImportSE
 
     '初期化
     Public Sub New()
-        On Error GoTo ErrorExit
         mRS = New ADODB.Recordset
         mRS.Open("SELECT * FROM UMA_RACE", gCon, ADODB.CursorTypeEnum.adOpenForwardOnly, ADODB.LockTypeEnum.adLockPessimistic, -1)
-ExitPoint:
-        Exit Sub
-ErrorExit:
-        Err.Raise(Err.Number, Err.Source, Err.Description)
     End Sub
 
     'レコードをセットして書き込む
